@@ -81,7 +81,7 @@ Partial Module bmBK3
         vSQL = vSQL & " WHERE OPDate = " & goFC.QuotDate(pvTxnDate)
         goFC.Execute(vSQL, vRecAffected)
         '小白卡使用紀錄檔-2
-        If DBTableExists(gCnt, "UCardLog2") Then
+        If DBTableExists(goFC, "UCardLog2") Then
             vSQL = "DELETE FROM " & "UCardLog2"
             vSQL = vSQL & " WHERE OPDate = " & goFC.QuotDate(pvTxnDate)
             goFC.Execute(vSQL, vRecAffected)

@@ -73,7 +73,7 @@ Partial Public Class fmAP306
         ' date rows are added and only the total and ratio rows remain.
         oDate = CDate(vDateB)
         Do While oDate <= CDate(vDateE)
-            vDate = FormatFS(oDate, gCalendar) & vbTab & Day(oDate)
+            vDate = FormatFS(oDate, gCalendar) & vbTab & DateAndTime.Day(oDate)
             fgReport2.AddItem(vDate)
             oDate = DateAdd(DateInterval.Day, 1, oDate)
         Loop

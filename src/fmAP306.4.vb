@@ -233,7 +233,7 @@ ErrorHandler:
         ' shift printing is on.
         Do While vTmp <= CVDate(vReportDateE)
 
-            vOPDate = Day(vTmp)
+            vOPDate = DateAndTime.Day(vTmp)
             v3 = CWeekDay(vTmp)
 
             CalcDailySales(vTmp, "", dCheckAmt, dCashOut, dPrePayAmt, dNIAmt, dDeductAmt, dSalesAmt, iCustTotal, dCustAvg, "")

@@ -42,7 +42,7 @@ Partial Public Class fmAP306
         ' day rows, then the total row, for five rows with the header.
         While lcDate <= CDate(lcDateE)
             lcWeekDay = CWeekDay(lcDate)
-            fgMReport.AddItem(Day(lcDate) & "(" & lcWeekDay & ")")
+            fgMReport.AddItem(DateAndTime.Day(lcDate) & "(" & lcWeekDay & ")")
             ' The visible cell holds only the day of the month and the weekday. RowData keeps the
             ' full Date for the row.
             fgMReport.RowData(fgMReport.Rows - 1) = lcDate
@@ -60,7 +60,7 @@ Partial Public Class fmAP306
 
         ' When the range starts on the 1st, the title shows only year and month, even if the end
         ' date is not the end of that month. Otherwise it shows both dates as yyyyMMdd.
-        If Day(CDate(lcDateB)) = 1 Then
+        If DateAndTime.Day(CDate(lcDateB)) = 1 Then
             lcHeader = _T("營收月報表(B)_", "") & Year(CDate(lcDateB)) & _T("年", "") & Month(CDate(lcDateB)) & _T("月份", "")
         Else
             lcHeader = _T("營收月報表(B)", "") & FormatFS(txtDateB.Text, "yyyyMMdd") & "-" & FormatFS(lcDateE, "yyyyMMdd")

@@ -70,7 +70,7 @@ Partial Public Class fmAP306
         Dim dTotal As Decimal = 0
         ' The end date is included.
         Do While dDay <= bmBase.CVDate(sDateE)
-            iday = Day(dDay)
+            iday = DateAndTime.Day(dDay)
 
             sTmp = bmBase.CWeekDay(CStr(dDay))
 

@@ -1,0 +1,394 @@
+' Plain stand-in for the ComponentOne VSPrinter 8 ActiveX print-preview control (AxVSPrinter8Lib.AxVSPrinter
+' and the VSPrinter8Lib enums), which is a renderer and printer that cannot be had here. It keeps the
+' document the code builds (paragraphs, tables, text at a position, pages and overlays) in twips, shows
+' PreviewPage, writes the HTML export at EndDoc and prints the pages through System.Drawing.Printing.
+Imports System.ComponentModel
+Imports System.Drawing.Printing
+
+Namespace VSPrinter8Lib
+    Public Enum TextAlignSettings
+        taLeftTop = 0 : taRightTop = 1 : taCenterTop = 2 : taJustTop = 3
+        taLeftMiddle = 4 : taRightMiddle = 5 : taCenterMiddle = 6 : taJustMiddle = 7
+        taLeftBottom = 8 : taRightBottom = 9 : taCenterBottom = 10 : taJustBottom = 11
+        taLeftBaseline = 12 : taRightBaseline = 13 : taCenterBaseline = 14 : taJustBaseline = 15
+    End Enum
+    Public Enum OrientationSettings
+        orPortrait = 0
+        orLandscape = 1
+    End Enum
+    Public Enum TableBorderSettings
+        tbNone = 0
+        tbAll = 7
+    End Enum
+    Public Enum PageBorderSettings
+        pbNone = 0
+        pbTopBottom = 5
+    End Enum
+    <Flags> Public Enum NavBarSettings
+        pbNone = 0
+        pbMenu = 1
+        pbVScrollBar = 2
+    End Enum
+    Public Enum PrintDialogSettings
+        pdPrint = 0
+        pdPrinter = 2
+    End Enum
+    Public Enum ExportFormatSettings
+        exFormatNone = 0
+        exFormatHTML = 1
+    End Enum
+End Namespace
+
+Namespace AxVSPrinter8Lib
+    Public Class AxVSPrinter
+        Inherits ScrollableControl
+        Implements ISupportInitialize
+        Private Const A4Width As Integer = 11906, A4Height As Integer = 16838
+
+        ''' <summary>One thing drawn on a page, in twips: text in a box, a box border, or a picture.</summary>
+        Private Class Piece
+            Public Text As String, Box As Rectangle, Align As StringAlignment, VAlign As StringAlignment
+            Public FontName As String, FontSize As Single, Bold As Boolean, Border As Boolean, Picture As Image
+            Public Overlay As Boolean, Shade As Color = Color.Empty
+        End Class
+
+        Private ReadOnly mPages As New List(Of List(Of Piece))
+        Private ReadOnly mHtml As New List(Of String)
+        Private mTarget As Integer = -1
+        Private mPreviewPage As Integer = 1
+        Private mZoom As Integer = 100
+        Private mColumn As Integer = 1
+
+        Public Event StartDocEvent As EventHandler
+        Public Event EndDocEvent As EventHandler
+
+        Public Property OcxState As AxHost.State
+        Public Property TableSep As String = "|;"
+        Public Property FontName As String = "Tahoma"
+        Public Property FontSize As Single = 10
+        Public Property FontBold As Boolean
+        Public Property TextAlign As VSPrinter8Lib.TextAlignSettings
+        Public Property LineSpacing As Integer = 100
+        Public Property SpaceBefore As Integer
+        Public Property MarginTop As Integer = 1440
+        Public Property MarginBottom As Integer = 1440
+        Public Property MarginLeft As Integer = 1440
+        Public Property MarginRight As Integer = 1440
+        Public Property CurrentX As Integer
+        Public Property CurrentY As Integer
+        Public Property Orientation As VSPrinter8Lib.OrientationSettings
+        Public Property Columns As Integer = 1
+        Public Property DocName As String = ""
+        Public Property ExportFile As String = ""
+        Public Property ExportFormat As VSPrinter8Lib.ExportFormatSettings
+        Public Property PhysicalPage As Boolean
+        Public Property Preview As Boolean = True
+        Public Property TableBorder As VSPrinter8Lib.TableBorderSettings = VSPrinter8Lib.TableBorderSettings.tbAll
+        Public Property PageBorder As VSPrinter8Lib.PageBorderSettings
+        Public Property LargeChangeVert As Integer
+        Public Property NavBar As VSPrinter8Lib.NavBarSettings
+        Public Property X1 As Integer
+        Public Property Y1 As Integer
+        Public Property X2 As Integer
+        Public Property Y2 As Integer
+        Public Property Device As String = New PrinterSettings().PrinterName
+
+        Public Sub New()
+            BackColor = Color.Gray
+            DoubleBuffered = True
+            AutoScroll = True
+        End Sub
+
+        Public Sub BeginInit() Implements ISupportInitialize.BeginInit
+        End Sub
+        Public Sub EndInit() Implements ISupportInitialize.EndInit
+        End Sub
+
+        Public ReadOnly Property PaperWidth As Integer
+            Get
+                Return A4Width
+            End Get
+        End Property
+        Public ReadOnly Property PageWidth As Integer
+            Get
+                Return If(Orientation = VSPrinter8Lib.OrientationSettings.orLandscape, A4Height, A4Width)
+            End Get
+        End Property
+        Public ReadOnly Property PageHeight As Integer
+            Get
+                Return If(Orientation = VSPrinter8Lib.OrientationSettings.orLandscape, A4Width, A4Height)
+            End Get
+        End Property
+        Public ReadOnly Property PageCount As Integer
+            Get
+                Return mPages.Count
+            End Get
+        End Property
+
+        Public Property Zoom As Integer
+            Get
+                Return mZoom
+            End Get
+            Set(value As Integer)
+                mZoom = value : UpdatePreview()
+            End Set
+        End Property
+
+        Public Property PreviewPage As Integer
+            Get
+                Return mPreviewPage
+            End Get
+            Set(value As Integer)
+                mPreviewPage = Math.Max(1, Math.Min(value, Math.Max(1, mPages.Count))) : UpdatePreview()
+            End Set
+        End Property
+
+        Public Property CurrentColumn As Integer
+            Get
+                Return mColumn
+            End Get
+            Set(value As Integer)
+                mColumn = value : CurrentY = MarginTop
+            End Set
+        End Property
+
+        Private ReadOnly Property ColumnWidth As Integer
+            Get
+                Return (PageWidth - MarginLeft - MarginRight) \ Math.Max(1, Columns)
+            End Get
+        End Property
+        Private ReadOnly Property ColumnLeft As Integer
+            Get
+                Return MarginLeft + (mColumn - 1) * ColumnWidth
+            End Get
+        End Property
+
+        Private ReadOnly Property LineHeight As Integer
+            Get
+                Return CInt(FontSize * 20 * Math.Max(LineSpacing, 100) / 100)
+            End Get
+        End Property
+
+        Public Sub StartDoc()
+            mPages.Clear() : mHtml.Clear()
+            mPages.Add(New List(Of Piece))
+            mColumn = 1 : mTarget = -1
+            CurrentX = MarginLeft : CurrentY = MarginTop
+            RaiseEvent StartDocEvent(Me, EventArgs.Empty)
+        End Sub
+
+        Public Sub NewPage()
+            mPages.Add(New List(Of Piece))
+            mColumn = 1 : CurrentY = MarginTop : CurrentX = MarginLeft
+        End Sub
+
+        Public Sub EndDoc()
+            RaiseEvent EndDocEvent(Me, EventArgs.Empty)
+            If ExportFile <> "" AndAlso ExportFormat = VSPrinter8Lib.ExportFormatSettings.exFormatHTML Then
+                Using w As New IO.StreamWriter(ExportFile.Replace("\", IO.Path.DirectorySeparatorChar), False, System.Text.Encoding.Default)
+                    w.WriteLine("<HTML>")
+                    w.WriteLine("<HEAD>")
+                    w.WriteLine("<TITLE>" & Net.WebUtility.HtmlEncode(DocName) & "</TITLE>")
+                    w.WriteLine("</HEAD>")
+                    w.WriteLine("<BODY>")
+                    For Each line In mHtml
+                        w.WriteLine(line)
+                    Next
+                    w.WriteLine("</BODY>")
+                    w.WriteLine("</HTML>")
+                End Using
+            End If
+            mPreviewPage = 1 : UpdatePreview()
+        End Sub
+
+        ''' <summary>Moves to the next column or page when h more twips do not fit above the bottom margin.</summary>
+        Private Sub Room(h As Integer)
+            If mTarget >= 0 OrElse CurrentY + h <= PageHeight - MarginBottom Then Exit Sub
+            If mColumn < Columns Then
+                CurrentColumn = mColumn + 1
+            Else
+                NewPage()
+            End If
+        End Sub
+
+        Private Function Add(text As String, box As Rectangle, align As StringAlignment, valign As StringAlignment) As Piece
+            Dim p As New Piece With {.Text = text, .Box = box, .Align = align, .VAlign = valign, .FontName = FontName,
+                                     .FontSize = FontSize, .Bold = FontBold, .Overlay = mTarget >= 0}
+            If mPages.Count = 0 Then mPages.Add(New List(Of Piece))
+            mPages(If(mTarget >= 0, mTarget, mPages.Count - 1)).Add(p)
+            Return p
+        End Function
+
+        Private Function HAlign() As StringAlignment
+            Select Case CInt(TextAlign) Mod 4
+                Case 1 : Return StringAlignment.Far
+                Case 2 : Return StringAlignment.Center
+                Case Else : Return StringAlignment.Near
+            End Select
+        End Function
+
+        ''' <summary>Each line of the text is a paragraph across the current column.</summary>
+        Public WriteOnly Property Paragraph As String
+            Set(value As String)
+                For Each line In CStr(value).Split({vbCrLf, vbLf}, StringSplitOptions.None)
+                    Room(SpaceBefore + LineHeight)
+                    CurrentY += SpaceBefore
+                    Add(line, New Rectangle(ColumnLeft, CurrentY, ColumnWidth, LineHeight), HAlign(), StringAlignment.Center)
+                    CurrentY += LineHeight
+                    If mTarget < 0 Then mHtml.Add("<P>" & Net.WebUtility.HtmlEncode(line) & "</P>")
+                Next
+            End Set
+        End Property
+
+        ''' <summary>Text at CurrentX/CurrentY; left, right or centre between the margins by TextAlign.</summary>
+        Public WriteOnly Property CtlText As String
+            Set(value As String)
+                Dim a = HAlign(), v = CInt(TextAlign) \ 4
+                Dim h = CInt(FontSize * 20)
+                Dim top = If(v = 0, CurrentY, If(v = 1, CurrentY - h \ 2, CurrentY - h))
+                Dim left = If(a = StringAlignment.Near, CurrentX, MarginLeft)
+                Add(CStr(value), New Rectangle(left, top, PageWidth - MarginRight - left, h), a, StringAlignment.Center)
+                If mTarget < 0 Then mHtml.Add("<P>" & Net.WebUtility.HtmlEncode(CStr(value)) & "</P>")
+            End Set
+        End Property
+
+        ''' <summary>Draws the picture into the box X1,Y1 - X2,Y2.</summary>
+        Public WriteOnly Property Picture As Image
+            Set(value As Image)
+                If value Is Nothing Then Exit Property
+                Add("", Rectangle.FromLTRB(X1, Y1, X2, Y2), StringAlignment.Near, StringAlignment.Near).Picture = value
+            End Set
+        End Property
+
+        ''' <summary>
+        ''' Adds the body rows (and the header rows when not appended to the previous table) as a table.
+        ''' The format holds one column a field: an alignment mark (&lt; ^ &gt;) and a width in twips.
+        ''' </summary>
+        Public Sub AddTable(format As Object, header As Object, Optional body As Object = "", Optional headerShade As Object = Nothing,
+                            Optional bodyShade As Object = Nothing, Optional addToPrevious As Object = False)
+            Dim colSep = TableSep.Chars(0), rowSep = TableSep.Chars(1)
+            Dim fmt = CStr(format).TrimEnd(rowSep).Split(colSep)
+            Dim append = TypeOf addToPrevious Is Boolean AndAlso CBool(addToPrevious)
+            Dim rows As New List(Of KeyValuePair(Of String, Object))
+            If CStr(header) <> "" AndAlso Not append Then rows.Add(New KeyValuePair(Of String, Object)(CStr(header), headerShade))
+            For Each r In CStr(body).Split(rowSep)
+                If r.Trim() <> "" Then rows.Add(New KeyValuePair(Of String, Object)(r, bodyShade))
+            Next
+            If append AndAlso mHtml.Count > 0 AndAlso mHtml(mHtml.Count - 1) = "</TABLE>" Then
+                mHtml.RemoveAt(mHtml.Count - 1)
+            Else
+                mHtml.Add("<TABLE BORDER=1>")
+            End If
+            For Each row In rows
+                Room(LineHeight)
+                Dim cells = row.Key.Split(colSep), x = ColumnLeft
+                Dim html As New System.Text.StringBuilder("<TR>")
+                For c = 0 To fmt.Length - 1
+                    Dim f = fmt(c).Trim(), align = StringAlignment.Near
+                    If f.StartsWith(">") Then align = StringAlignment.Far
+                    If f.StartsWith("^") Then align = StringAlignment.Center
+                    Dim w = CInt(Val(f.TrimStart("<"c, ">"c, "^"c, "=", "+"c, "~"c, "!"c)))
+                    Dim text = If(c < cells.Length, cells(c), "")
+                    Dim p = Add(text, New Rectangle(x, CurrentY, w, LineHeight), align, StringAlignment.Center)
+                    p.Border = TableBorder <> VSPrinter8Lib.TableBorderSettings.tbNone
+                    If TypeOf row.Value Is Color Then p.Shade = CType(row.Value, Color)
+                    html.Append("<TD>" & Net.WebUtility.HtmlEncode(text) & "</TD>")
+                    x += w
+                Next
+                mHtml.Add(html.Append("</TR>").ToString())
+                CurrentY += LineHeight
+            Next
+            mHtml.Add("</TABLE>")
+        End Sub
+
+        Public Sub StartOverlay(page As Integer)
+            mTarget = page - 1
+        End Sub
+
+        Public Sub EndOverlay()
+            mTarget = -1
+        End Sub
+
+        Public ReadOnly Property NDevices As Integer
+            Get
+                Return PrinterSettings.InstalledPrinters.Count
+            End Get
+        End Property
+
+        Public ReadOnly Property Devices(index As Integer) As String
+            Get
+                Return PrinterSettings.InstalledPrinters(index)
+            End Get
+        End Property
+
+        ''' <summary>Shows the printer dialog; the printer picked becomes Device. False when cancelled.</summary>
+        Public Function PrintDialog(setting As VSPrinter8Lib.PrintDialogSettings) As Boolean
+            Using dlg As New PrintDialog()
+                dlg.PrinterSettings.PrinterName = Device
+                If dlg.ShowDialog() <> DialogResult.OK Then Return False
+                Device = dlg.PrinterSettings.PrinterName
+                Return True
+            End Using
+        End Function
+
+        ''' <summary>Prints pages fromPage..toPage (all when 0) to Device.</summary>
+        Public Sub PrintDoc(Optional showDialog As Boolean = False, Optional fromPage As Integer = 0, Optional toPage As Integer = 0)
+            If showDialog AndAlso Not PrintDialog(VSPrinter8Lib.PrintDialogSettings.pdPrint) Then Exit Sub
+            If fromPage < 1 Then fromPage = 1
+            If toPage < 1 OrElse toPage > mPages.Count Then toPage = mPages.Count
+            Dim page = fromPage
+            Using doc As New PrintDocument()
+                doc.DocumentName = DocName
+                doc.PrinterSettings.PrinterName = Device
+                doc.DefaultPageSettings.Landscape = Orientation = VSPrinter8Lib.OrientationSettings.orLandscape
+                AddHandler doc.PrintPage, Sub(s, e)
+                                              e.Graphics.PageUnit = GraphicsUnit.Display
+                                              e.Graphics.ScaleTransform(100 / 1440.0F, 100 / 1440.0F)
+                                              DrawPage(e.Graphics, page)
+                                              page += 1
+                                              e.HasMorePages = page <= toPage
+                                          End Sub
+                doc.Print()
+            End Using
+        End Sub
+
+        Private Sub DrawPage(g As Graphics, page As Integer)
+            If page < 1 OrElse page > mPages.Count Then Exit Sub
+            For Each p In mPages(page - 1)
+                If p.Picture IsNot Nothing Then g.DrawImage(p.Picture, p.Box) : Continue For
+                If p.Shade <> Color.Empty Then
+                    Using b As New SolidBrush(p.Shade) : g.FillRectangle(b, p.Box) : End Using
+                End If
+                If p.Border Then
+                    Using pen As New Pen(Color.Black, 10) : g.DrawRectangle(pen, p.Box) : End Using
+                End If
+                ' font sizes are points: 20 twips a point
+                Using f As New Font(p.FontName, p.FontSize * 20, If(p.Bold, FontStyle.Bold, FontStyle.Regular), GraphicsUnit.Pixel),
+                      sf As New StringFormat With {.Alignment = p.Align, .LineAlignment = p.VAlign, .FormatFlags = StringFormatFlags.NoWrap}
+                    g.DrawString(p.Text, f, Brushes.Black, New RectangleF(p.Box.X + 40, p.Box.Y, Math.Max(0, p.Box.Width - 80), p.Box.Height), sf)
+                End Using
+            Next
+        End Sub
+
+        Private ReadOnly Property Scale As Single
+            Get
+                Return CSng(mZoom / 100.0 * 96 / 1440)
+            End Get
+        End Property
+
+        Private Sub UpdatePreview()
+            AutoScrollMinSize = New Size(CInt(PageWidth * Scale) + 20, CInt(PageHeight * Scale) + 20)
+            Invalidate()
+        End Sub
+
+        ''' <summary>Shows PreviewPage on a white sheet, scaled by Zoom.</summary>
+        Protected Overrides Sub OnPaint(e As PaintEventArgs)
+            MyBase.OnPaint(e)
+            Dim g = e.Graphics
+            g.TranslateTransform(AutoScrollPosition.X + 10, AutoScrollPosition.Y + 10)
+            g.ScaleTransform(Scale, Scale)
+            g.FillRectangle(Brushes.White, 0, 0, PageWidth, PageHeight)
+            DrawPage(g, mPreviewPage)
+        End Sub
+    End Class
+End Namespace
