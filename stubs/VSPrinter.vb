@@ -370,14 +370,14 @@ Namespace AxVSPrinter8Lib
             Next
         End Sub
 
-        Private ReadOnly Property Scale As Single
+        Private ReadOnly Property ZoomScale As Single
             Get
                 Return CSng(mZoom / 100.0 * 96 / 1440)
             End Get
         End Property
 
         Private Sub UpdatePreview()
-            AutoScrollMinSize = New Size(CInt(PageWidth * Scale) + 20, CInt(PageHeight * Scale) + 20)
+            AutoScrollMinSize = New Size(CInt(PageWidth * ZoomScale) + 20, CInt(PageHeight * ZoomScale) + 20)
             Invalidate()
         End Sub
 
@@ -386,7 +386,7 @@ Namespace AxVSPrinter8Lib
             MyBase.OnPaint(e)
             Dim g = e.Graphics
             g.TranslateTransform(AutoScrollPosition.X + 10, AutoScrollPosition.Y + 10)
-            g.ScaleTransform(Scale, Scale)
+            g.ScaleTransform(ZoomScale, ZoomScale)
             g.FillRectangle(Brushes.White, 0, 0, PageWidth, PageHeight)
             DrawPage(g, mPreviewPage)
         End Sub
