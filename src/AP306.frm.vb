@@ -108,8 +108,8 @@ Partial Public Class fmAP306
             .TextAlign = CType(7, VSPrinter8Lib.TextAlignSettings)
             .Paragraph = _T("統計期間", "") & " : " & StartDate & _T(" 至 ", "") & EndDate
             fpt.AddFGLine(_T("統計期間", "") & ": " & StartDate & _T(" 至 ", "") & EndDate)
-            sType = ""
-            sTypeName = ""
+            sType = sSelTypeNo
+            sTypeName = sSelTypeName
             If sType <> "" Then
                 FileLine = _T("統計類別", "") & ":" & sTypeName
                 .Paragraph = FileLine

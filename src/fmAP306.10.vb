@@ -222,7 +222,7 @@ Partial Public Class fmAP306
                 fgReport2(fgReport2.Rows - 1, i) = vRate & "%"
             End If
         Next
-        For i = 1 To fgReport2.Rows - 2
+        For i = 2 To fgReport2.Rows - 2
             fgReport2(i, fgReport2.Cols - 1) = FormatFS(ValFS(fgReport2(i, fgReport2.Cols - 1)), gAmtFmt)
         Next
         For i = 3 To fgReport2.Cols - 2

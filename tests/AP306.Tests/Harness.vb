@@ -92,14 +92,19 @@ Public Module Harness
                         Main.txtDateB.Text = psDateB
                         Main.txtDateE.Text = psDateE
                         Dim lTimer As New Timer With {.Interval = 100}
+                        Dim lBusy As New HashSet(Of Form)
                         AddHandler lTimer.Tick,
                             Sub()
-                                For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
-                                    If Not f.Visible OrElse Not f.Modal Then Continue For
-                                    lTimer.Stop()
+                                For Each lForm As Form In Application.OpenForms.Cast(Of Form).ToList()
+                                    Dim f = lForm
+                                    If Not f.Visible OrElse Not f.Modal OrElse lBusy.Contains(f) Then Continue For
+                                    lBusy.Add(f)
                                     lSeen.Add(Read(f))
-                                    If answer Is Nothing OrElse Not answer(f) Then Close(f)
-                                    lTimer.Start()
+                                    ' answered outside the tick: a modal window opened from a tick stops Mono
+                                    mUI.BeginInvoke(Sub()
+                                                        If answer Is Nothing OrElse Not answer(f) Then Close(f)
+                                                        lBusy.Remove(f)
+                                                    End Sub)
                                     Exit For
                                 Next
                             End Sub

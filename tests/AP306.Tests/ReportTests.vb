@@ -1,0 +1,148 @@
+''' <summary>The reports of the main window, from its buttons, on the rows of Data.</summary>
+Public Class ReportTests
+    Public Sub New()
+        Data.Load()
+    End Sub
+
+    Private Shared Function Report(action As Action(Of fmAP306), Optional answer As Func(Of Form, Boolean) = Nothing) As Seen
+        Return Run("2026/11/01", "2026/11/03", action, answer).Last()
+    End Function
+
+    <Fact>
+    Public Sub CashierReportA_RowADayAndTotals()
+        Dim r = Report(Sub(f) Click(f.cmdPrint))
+        Assert.Equal("frmPrint", r.Form)
+        Assert.Equal({"01(日)", "6", "2", "283", "850", "-80", "1,000", "0", "0", "0", "0", "1,770"}, r.Row("01(").Take(12))
+        Assert.Equal({"0", "0"}, r.Row("02(").Skip(1).Take(2))
+        Assert.Equal({"合計:", "9", "3", "289", "850", "-80", "1,000", "500", "0", "0", "440", "2,710"}, r.Row("合計").Take(12))
+    End Sub
+
+    <Fact>
+    Public Sub RevenueReportB_DaysTotalsAndPayments()
+        Dim r = Report(Sub(f) Click(f.cmdPrint1))
+        Assert.Equal({"2,600", "260"}, r.Row("合計").Skip(1).Take(2))
+        Assert.Equal("3,010", r.Row("合計")(13))
+        Assert.Equal({"信用卡", "1", "1,000"}, r.Row("信用卡").Take(3))
+        Assert.Equal({"外送", "1", "940"}, r.Row("外送").Take(3))
+        Assert.True(r.Pages >= 2)
+    End Sub
+
+    <Fact>
+    Public Sub ItemReportS_AllItemsOrPickedTypes()
+        Exec("DELETE FROM PRODRPT", "INSERT INTO PRODRPT (ProdDate, ItemName, Price, Qty, SaleQty, SaleAmt) VALUES ('2026/11/02', '珍奶', 100, 10, 6, 600)")
+        Dim all = Report(Sub(f)
+                             f.chkPrintByType.Checked = False
+                             Click(f.cmdPrint_S)
+                         End Sub)
+        Assert.Equal(3, all.Rows.Where(Function(x) x(0) = "宮保雞丁" OrElse x(0) = "珍奶" OrElse x(0) = "小籠包").Count())
+        Assert.Equal("600", all.Row("珍奶")(18))
+        Dim picked = Report(Sub(f)
+                                f.chkPrintByType.Checked = True
+                                Click(f.cmdPrint_S)
+                            End Sub,
+                            Function(frm)
+                                If TypeOf frm IsNot frmSelect Then Return False
+                                Dim grid = CType(frm, frmSelect).fgList
+                                grid.Row = grid.FindRow("2", 1, 0)
+                                GetType(Control).GetMethod("OnMouseDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(grid, {New MouseEventArgs(MouseButtons.Left, 1, 5, 5 + grid.RowHeight(0) * 2, 0)})
+                                frm.DialogResult = DialogResult.OK
+                                Return True
+                            End Function)
+        Assert.Contains(picked.Rows, Function(x) x(0) = "珍奶")
+        Assert.DoesNotContain(picked.Rows, Function(x) x(0) = "宮保雞丁")
+    End Sub
+
+    <Fact>
+    Public Sub MonthReportH_TotalsRefusalAndMonthCopies()
+        Dim r = Report(Sub(f) Click(f.cmdPrintH))
+        Assert.Equal({"總合計", "2,790", "9"}, r.Row("總合計").Take(3))
+        Dim refused = Run("2026/11/03", "2026/11/01", Sub(f) Click(f.cmdPrintH))
+        Assert.Equal("結束日期比開始日期大, 請檢查", refused.Single().Text)
+        Dim first = New Date(Now.Year, Now.Month, 1)
+        IO.File.Delete(IO.Path.Combine(App.Path, "ME.html"))
+        Run(Format(first, "yyyy/MM/dd"), Format(first, "yyyy/MM/dd"), Sub(f) Click(f.cmdPrintH))
+        Assert.Contains("<meta charset=""utf-8"">", IO.File.ReadAllText(IO.Path.Combine(App.Path, "ME.html")))
+    End Sub
+
+    <Fact>
+    Public Sub MonthAndYearHtml_WrittenToWorkFolder()
+        OnUI(Function()
+                 Main.GenMonthHtml("2026/11/01", "2026/11/03", "Month.html")
+                 Main.GenYearHtml("2026/10/01", "2026/11/30", "Year.html")
+                 Return 0
+             End Function)
+        Dim month = IO.File.ReadAllText(IO.Path.Combine(WorkDir, "Month.html"))
+        Assert.Contains("<TD>2,790</TD>", month)
+        Dim year = IO.File.ReadAllText(IO.Path.Combine(WorkDir, "Year.html"))
+        Assert.Contains("<TD>2,600</TD>", year)
+    End Sub
+
+    <Fact>
+    Public Sub DepartmentReportJ_TotalsAndRatios()
+        Dim r = Report(Sub(f) Click(f.cmdPrintJ))
+        Assert.Equal("合計", r.Rows.First(Function(x) x.Contains("服務費")).Last(Function(c) c <> ""))
+        Assert.Equal({"合計", "9", "1,000", "600", "1,000", "260", "2,860"}, r.Row("合計").Take(7))
+        Assert.Equal({"35%", "21%", "35%", "9.1%", "100%"}, r.Row("比率").Skip(2).Take(5))
+    End Sub
+
+    <Fact>
+    Public Sub DepartmentReportU_DaysAndShares()
+        Dim r = Report(Sub(f) Click(f.cmdPrint_U))
+        Assert.Equal({"合計", "600", "1000", "1000", "0", "2600", "250", "2350"}, r.Row("合計").Take(8))
+        Assert.Equal({"01(日)", "300", "1000", "400"}, r.Row("01(").Take(4))
+    End Sub
+
+    <Fact>
+    Public Sub TimeSlotReportK_AllOrPickedDepartmentAndRangeLimit()
+        Dim all = Report(Sub(f) Click(f.cmdPrintK))
+        Assert.Equal(3, all.Rows.Where(Function(x) x(0).EndsWith(")") AndAlso x(0).Contains("(K")).Count())
+        Assert.Equal("600", all.Rows.First(Function(x) x(0) = "晚餐")(4))
+        Dim one = Report(Sub(f) Click(f.cmdPrintK),
+                         Function(frm)
+                             If TypeOf frm Is frmSure Then frm.DialogResult = DialogResult.Yes : Return True
+                             If TypeOf frm IsNot frmCombo Then Return False
+                             Dim grid = CType(frm, frmCombo).fgCode
+                             grid.Row = grid.FindRow("K1", 1, 0)
+                             GetType(Control).GetMethod("OnMouseDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(grid, {New MouseEventArgs(MouseButtons.Left, 1, 5, 5 + grid.RowHeight(0) * grid.Row, 0)})
+                             Click(grid)
+                             Return True
+                         End Function)
+        Assert.Equal({"熱炒(K1)"}, one.Rows.Where(Function(x) x(0).Contains("(K")).Select(Function(x) x(0)))
+        Dim refused = Run("2026/10/01", "2026/11/03", Sub(f) Click(f.cmdPrintK))
+        Assert.Contains("frmMsg", refused.Select(Function(s) s.Form))
+        Assert.DoesNotContain("frmVSPBlank", refused.Select(Function(s) s.Form))
+    End Sub
+
+    <Fact>
+    Public Sub AreaReportM_AreasTotalsAndRefusals()
+        Dim r = Report(Sub(f) Click(f.cmdPrint_M))
+        Assert.Equal({"總合計", "3", "9", "2,600", "260", "100", "150", "2,610"}, r.Row("總合計").Take(8))
+        Assert.Equal(2, r.Rows.Where(Function(x) x(0).StartsWith("區別")).Count())
+        For Each range In {({"2026/11/03", "2026/11/01"}), ({"2026/10/01", "2026/11/30"})}
+            Dim refused = Run(range(0), range(1), Sub(f) Click(f.cmdPrint_M))
+            Assert.Equal("frmMsg", refused.Single().Form)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub DiscountReport_ByDayUserReasonAndItem()
+        Dim r = Report(Sub(f) Click(f.cmdPrintDiscountT))
+        Assert.Equal({"11/01(日)", "1", "100", "66.7%"}, r.Row("11/01").Take(4))
+        Assert.Equal({"U2", "1", "100"}, r.Row("U2").Take(3))
+        Assert.Equal({"折扣", "2026/11/01", "C002", "1", "100"}, r.Rows.Last(Function(x) x(0) = "折扣").Take(5))
+        Dim refused = Run("2026/11/03", "2026/11/01", Sub(f) Click(f.cmdPrintDiscountT))
+        Assert.Equal("frmMsg", refused.Single().Form)
+    End Sub
+
+    <Fact>
+    Public Sub ICCardReports_TransactionsCardsAndBalances()
+        Dim ic = Report(Sub(f) Click(f.cmdPrintIC))
+        Assert.Equal({"儲值", "1500"}, ic.Row("儲值").Take(2))
+        Assert.DoesNotContain(ic.Rows, Function(x) x(0) = "V03")
+        Dim cards = Report(Sub(f) Click(f.cmdICCard))
+        Assert.Equal({"小計", "", "13", "700"}, cards.Rows.First(Function(x) x(0) = "小計").Take(4))
+        Dim balance = Report(Sub(f) Click(f.cmdPrintICBalance))
+        Assert.Equal({"V01", "26-11-03", "-300"}, balance.Row("V01").Take(3))
+        Assert.Contains(balance.Rows, Function(x) x(0) = "V03")
+    End Sub
+End Class
