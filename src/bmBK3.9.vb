@@ -86,8 +86,8 @@ ErrorHandler:
                 gsAP7UpDir = "/" & LeftFS(gsAP7CID, 2) & "/" & gsAP7CID
             End If
         End If
-        If Not DirExists(App.Path & "\upload") Then
-            System.IO.Directory.CreateDirectory(App.Path & "\upload")
+        If Not DirExists(App.Path & "\Upload") Then
+            System.IO.Directory.CreateDirectory(App.Path & "\Upload")
         End If
         If Not goFC.GetParamValue("AP7Port", gsAP7Port) Then
             gsAP7Port = "3456"

@@ -106,6 +106,7 @@ ErrHand:
             vSQL = vSQL & " Order BY Remark, Code"
             GridFunc.FGLoad(fgKPtype, vSQL)
             fgKPtype.AutoSize(0)
+            GridFunc.FGLoad(fgShift, "Select ShiftID, ShiftName From SHIFT Order By ShiftID")
         End With
 
 

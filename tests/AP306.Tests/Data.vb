@@ -5,8 +5,7 @@ Public Module Data
     Public Sub Load()
         If mLoaded Then Exit Sub
         mLoaded = True
-        Exec("INSERT INTO xxCODE (CodeType, Code, Dscp, Remark) VALUES ('KPTYPE', 'K1', '熱炒', 'A'), ('KPTYPE', 'K2', '飲料', 'B'), ('KPTYPE', 'K3', '點心', 'A')",
-             "INSERT INTO xxCODE (CodeType, Code, Dscp, Remark) VALUES ('PayType', '1', '信用卡', ''), ('PayType', '2', '禮券', ''), ('PayType', '3', '悠遊卡', ''), ('PayType', '4', 'LinePay', ''), ('PayType', '5', '外送', '')",
+        Exec("INSERT INTO xxCODE (CodeType, Code, Dscp, Remark) VALUES ('PayType', '1', '信用卡', ''), ('PayType', '2', '禮券', ''), ('PayType', '3', '悠遊卡', ''), ('PayType', '4', 'LinePay', ''), ('PayType', '5', '外送', '')",
              "INSERT INTO xxCODE (CodeType, Code, Dscp, Remark) VALUES ('VCardLogType', '加值', '儲值', ''), ('VCardLogType', '抵扣', '消費', '')",
              "INSERT INTO SHIFT (ShiftID, ShiftName) VALUES ('1', '早班'), ('2', '晚班')",
              "INSERT INTO RPTTIMESET (ListNo, RptTimeName, TimeB, TimeE) VALUES (1, '午餐', '11:00', '14:00'), (2, '晚餐', '17:00', '21:00')",

@@ -41,6 +41,7 @@ Public Module Harness
             lCnt.Execute(IO.File.ReadAllText(IO.Path.Combine(lsBin, "schema.sql")))
             lCnt.Execute("INSERT INTO ID_RIGHT (GrpID, APID, ProgID, RFlag) VALUES ('ADMIN', 'BK', 'AP306', 'Y')")
             lCnt.Execute("INSERT INTO xxPARAM (ParamID, ParamValue) VALUES ('OPDate', '2026/11/30')")
+            lCnt.Execute("INSERT INTO xxCODE (CodeType, Code, Dscp, Remark) VALUES ('KPTYPE', 'K1', '熱炒', 'A'), ('KPTYPE', 'K2', '飲料', 'B'), ('KPTYPE', 'K3', '點心', 'A')")
             lCnt.Close()
             SaveSetting("SYS", "AP7", "WorkDir", WorkDir)
             SaveSetting("SYS", "ID", "GrpID", "ADMIN")
