@@ -204,9 +204,9 @@ L1:
 
         Select Case e.KeyCode
             Case Keys.Escape
-                ' Hide rather than Close keeps the instance and its rows for later calls.
-                ' KeyPreview lets Escape reach the form even when the grid has focus.
-                Me.Hide()
+                ' Closing a modal form only hides it, so the instance keeps its rows for later
+                ' calls. KeyPreview lets Escape reach the form even when the grid has focus.
+                Me.Close()
         End Select
     End Sub
 
@@ -248,7 +248,7 @@ L0:
     End Sub
 
     Private Sub cmdExit_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdExit.Click
-        Me.Hide()
+        Me.Close()
     End Sub
 
     Private Sub fgCode_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles fgCode.Click
@@ -267,7 +267,7 @@ L0:
         End If
 
 
-        Me.Hide()
+        Me.Close()
 
 L0:
         On Error Resume Next

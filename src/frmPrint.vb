@@ -176,9 +176,9 @@ ML_ERR:
 
     Private Sub cmdExit_Click(sender As System.Object, e As System.EventArgs) Handles cmdExit.Click
         On Error Resume Next
-        ' The form is hidden, not closed, so the same instance and its document can be shown
+        ' Closing a modal form only hides it, so the same instance and its document can be shown
         ' again.
-        Me.Hide()
+        Me.Close()
     End Sub
 
     Private Sub cmdSetupPrinter_Click(sender As System.Object, e As System.EventArgs) Handles cmdSetupPrinter.Click

@@ -170,7 +170,7 @@ End Sub
 Private Sub cmdExit_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdExit.Click
 
     On Error Resume Next
-    Me.Hide()
+    Me.Close()
 End Sub
 
 

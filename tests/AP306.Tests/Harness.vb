@@ -149,8 +149,10 @@ Public Module Harness
     End Function
 
     Private Sub Close(f As Form)
-        If TypeOf f Is frmPrint OrElse TypeOf f Is frmVSPBlank Then
-            f.Hide()
+        If TypeOf f Is frmPrint Then
+            Click(CType(f, frmPrint).cmdExit)
+        ElseIf TypeOf f Is frmVSPBlank Then
+            Click(CType(f, frmVSPBlank).cmdExit)
         Else
             f.DialogResult = DialogResult.Cancel
         End If
