@@ -342,9 +342,8 @@ Namespace AxVSPrinter8Lib
                 doc.PrinterSettings.PrinterName = Device
                 doc.DefaultPageSettings.Landscape = Orientation = VSPrinter8Lib.OrientationSettings.orLandscape
                 AddHandler doc.PrintPage, Sub(s, e)
-                                              e.Graphics.PageUnit = GraphicsUnit.Display
-                                              e.Graphics.ScaleTransform(100 / 1440.0F, 100 / 1440.0F)
-                                              DrawPage(e.Graphics, page)
+                                              e.Graphics.PageUnit = GraphicsUnit.Point
+                                              DrawPage(e.Graphics, page, 72 / 1440.0F, 1)
                                               page += 1
                                               e.HasMorePages = page <= toPage
                                           End Sub
@@ -352,20 +351,19 @@ Namespace AxVSPrinter8Lib
             End Using
         End Sub
 
-        Private Sub DrawPage(g As Graphics, page As Integer)
+        ''' <summary>Draws a page; k turns twips into the device's units, fontScale scales the point sizes.</summary>
+        Private Sub DrawPage(g As Graphics, page As Integer, k As Single, fontScale As Single)
             If page < 1 OrElse page > mPages.Count Then Exit Sub
             For Each p In mPages(page - 1)
-                If p.Picture IsNot Nothing Then g.DrawImage(p.Picture, p.Box) : Continue For
+                Dim box As New RectangleF(p.Box.X * k, p.Box.Y * k, p.Box.Width * k, p.Box.Height * k)
+                If p.Picture IsNot Nothing Then g.DrawImage(p.Picture, box) : Continue For
                 If p.Shade <> Color.Empty Then
-                    Using b As New SolidBrush(p.Shade) : g.FillRectangle(b, p.Box) : End Using
+                    Using b As New SolidBrush(p.Shade) : g.FillRectangle(b, box) : End Using
                 End If
-                If p.Border Then
-                    Using pen As New Pen(Color.Black, 10) : g.DrawRectangle(pen, p.Box) : End Using
-                End If
-                ' font sizes are points: 20 twips a point
-                Using f As New Font(p.FontName, p.FontSize * 20, If(p.Bold, FontStyle.Bold, FontStyle.Regular), GraphicsUnit.Pixel),
-                      sf As New StringFormat With {.Alignment = p.Align, .LineAlignment = p.VAlign, .FormatFlags = StringFormatFlags.NoWrap}
-                    g.DrawString(p.Text, f, Brushes.Black, New RectangleF(p.Box.X + 40, p.Box.Y, Math.Max(0, p.Box.Width - 80), p.Box.Height), sf)
+                If p.Border Then g.DrawRectangle(Pens.Black, box.X, box.Y, box.Width, box.Height)
+                Using f As New Font(p.FontName, p.FontSize * fontScale, If(p.Bold, FontStyle.Bold, FontStyle.Regular), GraphicsUnit.Point),
+                      sf As New StringFormat With {.Alignment = p.Align, .LineAlignment = p.VAlign, .FormatFlags = StringFormatFlags.NoWrap Or StringFormatFlags.NoClip}
+                    g.DrawString(p.Text, f, Brushes.Black, New RectangleF(box.X + 40 * k, box.Y, Math.Max(0, box.Width - 80 * k), box.Height), sf)
                 End Using
             Next
         End Sub
@@ -386,9 +384,8 @@ Namespace AxVSPrinter8Lib
             MyBase.OnPaint(e)
             Dim g = e.Graphics
             g.TranslateTransform(AutoScrollPosition.X + 10, AutoScrollPosition.Y + 10)
-            g.ScaleTransform(ZoomScale, ZoomScale)
-            g.FillRectangle(Brushes.White, 0, 0, PageWidth, PageHeight)
-            DrawPage(g, mPreviewPage)
+            g.FillRectangle(Brushes.White, 0, 0, PageWidth * ZoomScale, PageHeight * ZoomScale)
+            DrawPage(g, mPreviewPage, ZoomScale, mZoom / 100.0F)
         End Sub
     End Class
 End Namespace
