@@ -43,7 +43,7 @@ Public Class FitsConnection
         For i = 0 To pValues.Length - 1
             lParams("@p" & i) = pValues(i)
         Next
-        Return New FitsRS(mCnt.Execute(psSQL, 0, , lParams))
+        Return New FitsRS(mCnt.Execute(psSQL, 0, lParams))
     End Function
 
     Public Function ExecuteCMD(Optional ByVal psSQL As String = "", Optional ByRef piRecAffected As Integer = 0) As Boolean

@@ -45,7 +45,7 @@ Namespace ADODB
         End Sub
 
         ''' <summary>Runs a statement; a query's rows come back in a Recordset, the count of changed rows in recAffected.</summary>
-        Public Function Execute(sql As String, Optional ByRef recAffected As Object = Nothing, Optional options As Integer = -1,
+        Public Function Execute(sql As String, Optional ByRef recAffected As Object = Nothing,
                                 Optional params As IDictionary(Of String, Object) = Nothing) As Recordset
             Using cmd = mCnt.CreateCommand()
                 cmd.CommandText = sql
@@ -92,11 +92,6 @@ Namespace ADODB
             mTable = table
         End Sub
 
-        Public ReadOnly Property Table As DataTable
-            Get
-                Return mTable
-            End Get
-        End Property
         Public ReadOnly Property EOF As Boolean
             Get
                 Return mPos >= mTable.Rows.Count
