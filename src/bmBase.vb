@@ -362,7 +362,12 @@ Public Module bmBase
 
     ''' <summary>Opens a document or program through the system's shell.</summary>
     Public Sub StartDoc(ByVal psFile As String, ByVal piStyle As Integer)
-        Process.Start(New ProcessStartInfo(psFile) With {.UseShellExecute = True})
+        ' Mono on Unix hands no document to the desktop: xdg-open opens it there.
+        If Environment.OSVersion.Platform = PlatformID.Unix Then
+            Process.Start(New ProcessStartInfo("xdg-open", """" & psFile.Replace("\", "/") & """") With {.UseShellExecute = False})
+        Else
+            Process.Start(New ProcessStartInfo(psFile) With {.UseShellExecute = True})
+        End If
     End Sub
 
     ''' <summary>Runs a command line and waits for it, piTimeout seconds at most.</summary>

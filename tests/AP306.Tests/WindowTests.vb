@@ -55,6 +55,15 @@ Public Class WindowTests
         Run("2026/11/01", "2026/11/03", Sub(f) dblClick.Invoke(f.lblMode, {EventArgs.Empty}))
         gERRFile = lsErr
         Assert.Equal("沒找到檔案:" & IO.Path.Combine(WorkDir, "missing.err"), OnUI(Function() Main.lblMsg.Text))
+        ' with no desktop, xdg-open hands the file to $BROWSER
+        Dim lsCopy = IO.Path.Combine(WorkDir, "opened.log")
+        Environment.SetEnvironmentVariable("BROWSER", "cp %s " & lsCopy)
+        Run("2026/11/01", "2026/11/03", Sub(f) dblClick.Invoke(f.lblDate, {EventArgs.Empty}))
+        For i = 1 To 50
+            If IO.File.Exists(lsCopy) Then Exit For
+            Threading.Thread.Sleep(100)
+        Next
+        Assert.Contains("Init OK", IO.File.ReadAllText(lsCopy))
         Dim months = Run("2026/10/05", "2026/11/03", Sub(f) Click(f.lblTitle))
         Assert.Equal({"10", CStr(Now.Month)}, months.Select(Function(s) s.Text))
     End Sub
