@@ -41,6 +41,7 @@ Namespace C1.Win.C1FlexGrid.Classic
         Private mTopRow As Integer = 1
         Private mRow As Integer = -1
         Private mMouseRow As Integer = -1
+        Private ReadOnly mVScroll As New VScrollBar With {.Dock = DockStyle.Right, .Visible = False}
 
         Public Property FixedRows As Integer = 1
         Public Property FixedCols As Integer = 1
@@ -56,7 +57,7 @@ Namespace C1.Win.C1FlexGrid.Classic
         Public Property BackColorAlternate As Color
         Public Property BackColorSel As Color = SystemColors.Highlight
         Public Property ForeColorSel As Color = SystemColors.HighlightText
-        Public Property ScrollBars As ScrollBars
+        Public Property ScrollBars As ScrollBars = ScrollBars.Both
         Public Property SelectionMode As SelModeSettings
         Public Property VisualStyle As C1.Win.C1FlexGrid.VisualStyle
 
@@ -64,6 +65,8 @@ Namespace C1.Win.C1FlexGrid.Classic
             DoubleBuffered = True
             BackColor = SystemColors.Window
             Rows = 1
+            Controls.Add(mVScroll)
+            AddHandler mVScroll.ValueChanged, Sub() TopRow = FixedRows + mVScroll.Value
         End Sub
 
         Public Sub BeginInit() Implements ISupportInitialize.BeginInit
@@ -285,8 +288,24 @@ Namespace C1.Win.C1FlexGrid.Classic
             MyBase.OnMouseDown(e)
         End Sub
 
+        Protected Overrides Sub OnMouseWheel(e As MouseEventArgs)
+            If mVScroll.Visible Then mVScroll.Value = Math.Max(0, Math.Min(mVScroll.Maximum - mVScroll.LargeChange + 1, mVScroll.Value - Math.Sign(e.Delta) * 3))
+            MyBase.OnMouseWheel(e)
+        End Sub
+
+        ''' <summary>A vertical scroll bar, where ScrollBars allows it, when the rows pass the height.</summary>
+        Private Sub SetScrollBar(h As Integer)
+            Dim page = Math.Max(1, (ClientSize.Height - FixedRows * h) \ h), n = Rows - FixedRows
+            mVScroll.Visible = (ScrollBars And ScrollBars.Vertical) <> 0 AndAlso n > page
+            If Not mVScroll.Visible Then Exit Sub
+            mVScroll.LargeChange = page
+            mVScroll.Maximum = n - 1
+            mVScroll.Value = Math.Min(mVScroll.Value, n - page)
+        End Sub
+
         Protected Overrides Sub OnPaint(e As PaintEventArgs)
             Dim g = e.Graphics, h = RowHeight(0), y = 0
+            SetScrollBar(h)
             For r = 0 To Rows - 1
                 If mRowHidden(r) OrElse (r >= FixedRows AndAlso r < mTopRow) Then Continue For
                 If y > Height Then Exit For

@@ -42,14 +42,18 @@ Public Class ReportTests
                             End Sub,
                             Function(frm)
                                 If TypeOf frm IsNot frmSelect Then Return False
+                                ' one type fits below the header: the wheel scrolls to the last one, which the click picks
                                 Dim grid = CType(frm, frmSelect).fgList
-                                grid.Row = grid.FindRow("2", 1, 0)
-                                GetType(Control).GetMethod("OnMouseDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(grid, {New MouseEventArgs(MouseButtons.Left, 1, 5, 5 + grid.RowHeight(0) * 2, 0)})
+                                frm.ClientSize = New Drawing.Size(520, frm.ClientSize.Height - grid.ClientSize.Height + grid.RowHeight(0) * 2)
+                                grid.Refresh()
+                                For Each lsEvent In {"OnMouseWheel", "OnMouseDown"}
+                                    GetType(Control).GetMethod(lsEvent, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(grid, {New MouseEventArgs(MouseButtons.Left, 1, 5, 5 + grid.RowHeight(0), -120)})
+                                Next
                                 frm.DialogResult = DialogResult.OK
                                 Return True
                             End Function)
-        Assert.Contains(picked.Rows, Function(x) x(0) = "珍奶")
-        Assert.DoesNotContain(picked.Rows, Function(x) x(0) = "宮保雞丁")
+        Assert.Contains(picked.Rows, Function(x) x(0) = "小籠包")
+        Assert.DoesNotContain(picked.Rows, Function(x) x(0) = "宮保雞丁" OrElse x(0) = "珍奶")
     End Sub
 
     <Fact>
