@@ -58,6 +58,7 @@ Namespace AxVSPrinter8Lib
         Private mPreviewPage As Integer = 1
         Private mZoom As Integer = 100
         Private mColumn As Integer = 1
+        Private mLineBottom As Integer
 
         Public Event StartDocEvent As EventHandler
         Public Event EndDocEvent As EventHandler
@@ -163,23 +164,33 @@ Namespace AxVSPrinter8Lib
             End Get
         End Property
 
+        ''' <summary>A line of the current font (Latin and Chinese), times LineSpacing.</summary>
         Private ReadOnly Property LineHeight As Integer
             Get
-                Return CInt(FontSize * 20 * Math.Max(LineSpacing, 100) / 100)
+                Return CInt(Measure("日Ag").Height * Math.Max(LineSpacing, 100) / 100)
             End Get
         End Property
+
+        ''' <summary>The size of a line of text in the current font, in twips (measured ten times as large, so screen pixels don't round it).</summary>
+        Private Function Measure(text As String) As SizeF
+            Using f As New Font(FontName, FontSize * 10, If(FontBold, FontStyle.Bold, FontStyle.Regular), GraphicsUnit.Point),
+                  bmp As New Bitmap(1, 1), g = Graphics.FromImage(bmp)
+                Dim s = g.MeasureString(text, f)
+                Return New SizeF(s.Width * 144 / g.DpiX, s.Height * 144 / g.DpiY)
+            End Using
+        End Function
 
         Public Sub StartDoc()
             mPages.Clear() : mHtml.Clear()
             mPages.Add(New List(Of Piece))
-            mColumn = 1 : mTarget = -1
+            mColumn = 1 : mTarget = -1 : mLineBottom = 0
             CurrentX = MarginLeft : CurrentY = MarginTop
             RaiseEvent StartDocEvent(Me, EventArgs.Empty)
         End Sub
 
         Public Sub NewPage()
             mPages.Add(New List(Of Piece))
-            mColumn = 1 : CurrentY = MarginTop : CurrentX = MarginLeft
+            mColumn = 1 : CurrentY = MarginTop : CurrentX = MarginLeft : mLineBottom = 0
         End Sub
 
         Public Sub EndDoc()
@@ -201,15 +212,19 @@ Namespace AxVSPrinter8Lib
             mPreviewPage = 1 : UpdatePreview()
         End Sub
 
-        ''' <summary>Moves to the next column or page when h more twips do not fit above the bottom margin.</summary>
-        Private Sub Room(h As Integer)
-            If mTarget >= 0 OrElse CurrentY + h <= PageHeight - MarginBottom Then Exit Sub
+        ''' <summary>
+        ''' Moves to the next column or page when h more twips do not fit above the bottom margin;
+        ''' True when it moved.
+        ''' </summary>
+        Private Function Room(h As Integer) As Boolean
+            If mTarget >= 0 OrElse CurrentY + h <= PageHeight - MarginBottom Then Return False
             If mColumn < Columns Then
                 CurrentColumn = mColumn + 1
             Else
                 NewPage()
             End If
-        End Sub
+            Return True
+        End Function
 
         Private Function Add(text As String, box As Rectangle, align As StringAlignment, valign As StringAlignment) As Piece
             Dim p As New Piece With {.Text = text, .Box = box, .Align = align, .VAlign = valign, .FontName = FontName,
@@ -227,27 +242,36 @@ Namespace AxVSPrinter8Lib
             End Select
         End Function
 
-        ''' <summary>Each line of the text is a paragraph across the current column.</summary>
+        ''' <summary>
+        ''' Each line of the text is a paragraph across the current column; the first goes on after
+        ''' text that CtlText put on the line at CurrentY.
+        ''' </summary>
         Public WriteOnly Property Paragraph As String
             Set(value As String)
                 For Each line In CStr(value).Split({vbCrLf, vbLf}, StringSplitOptions.None)
-                    Room(SpaceBefore + LineHeight)
-                    CurrentY += SpaceBefore
-                    Add(line, New Rectangle(ColumnLeft, CurrentY, ColumnWidth, LineHeight), HAlign(), StringAlignment.Center)
-                    CurrentY += LineHeight
+                    If mLineBottom <= CurrentY Then
+                        Room(SpaceBefore + LineHeight)
+                        CurrentY += SpaceBefore : CurrentX = ColumnLeft
+                    End If
+                    Add(line, New Rectangle(CurrentX, CurrentY, ColumnLeft + ColumnWidth - CurrentX, LineHeight), HAlign(), StringAlignment.Center)
+                    CurrentY = Math.Max(CurrentY + LineHeight, mLineBottom)
+                    CurrentX = ColumnLeft : mLineBottom = 0
                     If mTarget < 0 Then mHtml.Add("<P>" & Net.WebUtility.HtmlEncode(line) & "</P>")
                 Next
             End Set
         End Property
 
-        ''' <summary>Text at CurrentX/CurrentY; left, right or centre between the margins by TextAlign.</summary>
+        ''' <summary>
+        ''' A line of text from CurrentY down: left-aligned at CurrentX, which moves to its end, or
+        ''' centred or right-aligned between the margins.
+        ''' </summary>
         Public WriteOnly Property CtlText As String
             Set(value As String)
-                Dim a = HAlign(), v = CInt(TextAlign) \ 4
-                Dim h = CInt(FontSize * 20)
-                Dim top = If(v = 0, CurrentY, If(v = 1, CurrentY - h \ 2, CurrentY - h))
+                Dim a = HAlign(), h = CInt(Measure("日Ag").Height)
                 Dim left = If(a = StringAlignment.Near, CurrentX, MarginLeft)
-                Add(CStr(value), New Rectangle(left, top, PageWidth - MarginRight - left, h), a, StringAlignment.Center)
+                Add(CStr(value), New Rectangle(left, CurrentY, PageWidth - MarginRight - left, h), a, StringAlignment.Center)
+                If a = StringAlignment.Near Then CurrentX += CInt(Measure(CStr(value)).Width)
+                mLineBottom = Math.Max(mLineBottom, CurrentY + h)
                 If mTarget < 0 Then mHtml.Add("<P>" & Net.WebUtility.HtmlEncode(CStr(value)) & "</P>")
             End Set
         End Property
@@ -261,44 +285,58 @@ Namespace AxVSPrinter8Lib
         End Property
 
         ''' <summary>
-        ''' Adds the body rows (and the header rows when not appended to the previous table) as a table.
+        ''' Adds the body rows (and the header rows when not appended to the previous table) as a table;
+        ''' the header rows are printed again above the rows that a page or column break moves on.
         ''' The format holds one column a field: an alignment mark (&lt; ^ &gt;) and a width in twips.
+        ''' A shade is a Color or an OLE colour number.
         ''' </summary>
         Public Sub AddTable(format As Object, header As Object, Optional body As Object = "", Optional headerShade As Object = Nothing,
                             Optional bodyShade As Object = Nothing, Optional addToPrevious As Object = False)
             Dim colSep = TableSep.Chars(0), rowSep = TableSep.Chars(1)
             Dim fmt = CStr(format).TrimEnd(rowSep).Split(colSep)
             Dim append = TypeOf addToPrevious Is Boolean AndAlso CBool(addToPrevious)
-            Dim rows As New List(Of KeyValuePair(Of String, Object))
-            If CStr(header) <> "" AndAlso Not append Then rows.Add(New KeyValuePair(Of String, Object)(CStr(header), headerShade))
-            For Each r In CStr(body).Split(rowSep)
-                If r.Trim() <> "" Then rows.Add(New KeyValuePair(Of String, Object)(r, bodyShade))
-            Next
+            Dim heads = CStr(header).Split(rowSep).Where(Function(r) r.Trim() <> "").ToList()
             If append AndAlso mHtml.Count > 0 AndAlso mHtml(mHtml.Count - 1) = "</TABLE>" Then
                 mHtml.RemoveAt(mHtml.Count - 1)
             Else
                 mHtml.Add("<TABLE BORDER=1>")
             End If
-            For Each row In rows
-                Room(LineHeight)
-                Dim cells = row.Key.Split(colSep), x = ColumnLeft
-                Dim html As New System.Text.StringBuilder("<TR>")
-                For c = 0 To fmt.Length - 1
-                    Dim f = fmt(c).Trim(), align = StringAlignment.Near
-                    If f.StartsWith(">") Then align = StringAlignment.Far
-                    If f.StartsWith("^") Then align = StringAlignment.Center
-                    Dim w = CInt(Val(f.TrimStart("<"c, ">"c, "^"c, "=", "+"c, "~"c, "!"c)))
-                    Dim text = If(c < cells.Length, cells(c), "")
-                    Dim p = Add(text, New Rectangle(x, CurrentY, w, LineHeight), align, StringAlignment.Center)
-                    p.Border = TableBorder <> VSPrinter8Lib.TableBorderSettings.tbNone
-                    If TypeOf row.Value Is Color Then p.Shade = CType(row.Value, Color)
-                    html.Append("<TD>" & Net.WebUtility.HtmlEncode(text) & "</TD>")
-                    x += w
+            If Not append Then
+                For Each r In heads
+                    Room(LineHeight)
+                    AddRow(fmt, r.Split(colSep), headerShade, True)
                 Next
-                mHtml.Add(html.Append("</TR>").ToString())
-                CurrentY += LineHeight
+            End If
+            For Each r In CStr(body).Split(rowSep).Where(Function(x) x.Trim() <> "")
+                If Room(LineHeight) Then
+                    For Each h In heads
+                        AddRow(fmt, h.Split(colSep), headerShade, False)
+                    Next
+                End If
+                AddRow(fmt, r.Split(colSep), bodyShade, True)
             Next
             mHtml.Add("</TABLE>")
+        End Sub
+
+        ''' <summary>One table row at CurrentY, each cell in its column; html adds it to the HTML export.</summary>
+        Private Sub AddRow(fmt() As String, cells() As String, shade As Object, html As Boolean)
+            Dim x = ColumnLeft, h = LineHeight
+            Dim tr As New System.Text.StringBuilder("<TR>")
+            For c = 0 To fmt.Length - 1
+                Dim f = fmt(c).Trim(), align = StringAlignment.Near
+                If f.StartsWith(">") Then align = StringAlignment.Far
+                If f.StartsWith("^") Then align = StringAlignment.Center
+                Dim w = CInt(Val(f.TrimStart("<"c, ">"c, "^"c, "=", "+"c, "~"c, "!"c)))
+                Dim text = If(c < cells.Length, cells(c), "")
+                Dim p = Add(text, New Rectangle(x, CurrentY, w, h), align, StringAlignment.Center)
+                p.Border = TableBorder <> VSPrinter8Lib.TableBorderSettings.tbNone
+                If TypeOf shade Is Color Then p.Shade = CType(shade, Color)
+                If TypeOf shade Is Integer Then p.Shade = ColorTranslator.FromOle(CInt(shade))
+                tr.Append("<TD>" & Net.WebUtility.HtmlEncode(text) & "</TD>")
+                x += w
+            Next
+            If html Then mHtml.Add(tr.Append("</TR>").ToString())
+            CurrentY += h
         End Sub
 
         Public Sub StartOverlay(page As Integer)
@@ -343,7 +381,7 @@ Namespace AxVSPrinter8Lib
                 doc.DefaultPageSettings.Landscape = Orientation = VSPrinter8Lib.OrientationSettings.orLandscape
                 AddHandler doc.PrintPage, Sub(s, e)
                                               e.Graphics.PageUnit = GraphicsUnit.Point
-                                              DrawPage(e.Graphics, page, 72 / 1440.0F, 1)
+                                              DrawPage(e.Graphics, page, 72 / 1440.0F)
                                               page += 1
                                               e.HasMorePages = page <= toPage
                                           End Sub
@@ -351,8 +389,8 @@ Namespace AxVSPrinter8Lib
             End Using
         End Sub
 
-        ''' <summary>Draws a page; k turns twips into the device's units, fontScale scales the point sizes.</summary>
-        Private Sub DrawPage(g As Graphics, page As Integer, k As Single, fontScale As Single)
+        ''' <summary>Draws a page; k turns twips into the device's units.</summary>
+        Private Sub DrawPage(g As Graphics, page As Integer, k As Single)
             If page < 1 OrElse page > mPages.Count Then Exit Sub
             For Each p In mPages(page - 1)
                 Dim box As New RectangleF(p.Box.X * k, p.Box.Y * k, p.Box.Width * k, p.Box.Height * k)
@@ -361,9 +399,12 @@ Namespace AxVSPrinter8Lib
                     Using b As New SolidBrush(p.Shade) : g.FillRectangle(b, box) : End Using
                 End If
                 If p.Border Then g.DrawRectangle(Pens.Black, box.X, box.Y, box.Width, box.Height)
-                Using f As New Font(p.FontName, p.FontSize * fontScale, If(p.Bold, FontStyle.Bold, FontStyle.Regular), GraphicsUnit.Point),
-                      sf As New StringFormat With {.Alignment = p.Align, .LineAlignment = p.VAlign, .FormatFlags = StringFormatFlags.NoWrap Or StringFormatFlags.NoClip}
-                    g.DrawString(p.Text, f, Brushes.Black, New RectangleF(box.X + 40 * k, box.Y, Math.Max(0, box.Width - 80 * k), box.Height), sf)
+                ' the text is clipped to its box, less a margin on either side
+                Dim inner As New RectangleF(box.X + 40 * k, box.Y, box.Width - 80 * k, box.Height)
+                If inner.Width <= 0 Then Continue For
+                Using f As New Font(p.FontName, p.FontSize, If(p.Bold, FontStyle.Bold, FontStyle.Regular), GraphicsUnit.Point),
+                      sf As New StringFormat With {.Alignment = p.Align, .LineAlignment = p.VAlign, .FormatFlags = StringFormatFlags.NoWrap}
+                    g.DrawString(p.Text, f, Brushes.Black, inner, sf)
                 End Using
             Next
         End Sub
@@ -384,8 +425,12 @@ Namespace AxVSPrinter8Lib
             MyBase.OnPaint(e)
             Dim g = e.Graphics
             g.TranslateTransform(AutoScrollPosition.X + 10, AutoScrollPosition.Y + 10)
-            g.FillRectangle(Brushes.White, 0, 0, PageWidth * ZoomScale, PageHeight * ZoomScale)
-            DrawPage(g, mPreviewPage, ZoomScale, mZoom / 100.0F)
+            ' the page drawn at 100%, then scaled as a picture, so the text keeps the widths it was laid out with
+            Using bmp As New Bitmap(PageWidth * 96 \ 1440, PageHeight * 96 \ 1440), pg = Graphics.FromImage(bmp)
+                pg.Clear(Color.White)
+                DrawPage(pg, mPreviewPage, 96 / 1440.0F)
+                g.DrawImage(bmp, 0, 0, bmp.Width * mZoom / 100.0F, bmp.Height * mZoom / 100.0F)
+            End Using
         End Sub
     End Class
 End Namespace

@@ -97,6 +97,8 @@ Public Class WindowTests
         Dim lsHtml = IO.File.ReadAllText(lsFile)
         Assert.Contains("<HEAD>" & Environment.NewLine & "<meta charset='utf-8'>", lsHtml)
         Assert.Contains("<TD>U2</TD>", lsHtml)
+        Assert.Contains("<TD>金額</TD>", Net.WebUtility.HtmlDecode(lsHtml))
+        Assert.DoesNotContain("金額;", Net.WebUtility.HtmlDecode(lsHtml))
         Assert.Equal("已轉出折扣統計表.html", seen.Last().Text)
     End Sub
 
