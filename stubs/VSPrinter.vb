@@ -380,8 +380,11 @@ Namespace AxVSPrinter8Lib
                 doc.PrinterSettings.PrinterName = Device
                 doc.DefaultPageSettings.Landscape = Orientation = VSPrinter8Lib.OrientationSettings.orLandscape
                 AddHandler doc.PrintPage, Sub(s, e)
+                                              ' the page as the preview shows it, drawn three times as fine
                                               e.Graphics.PageUnit = GraphicsUnit.Point
-                                              DrawPage(e.Graphics, page, 72 / 1440.0F)
+                                              Using bmp = PageImage(page, 3)
+                                                  e.Graphics.DrawImage(bmp, 0, 0, PageWidth / 20.0F, PageHeight / 20.0F)
+                                              End Using
                                               page += 1
                                               e.HasMorePages = page <= toPage
                                           End Sub
@@ -389,25 +392,33 @@ Namespace AxVSPrinter8Lib
             End Using
         End Sub
 
-        ''' <summary>Draws a page; k turns twips into the device's units.</summary>
-        Private Sub DrawPage(g As Graphics, page As Integer, k As Single)
-            If page < 1 OrElse page > mPages.Count Then Exit Sub
-            For Each p In mPages(page - 1)
-                Dim box As New RectangleF(p.Box.X * k, p.Box.Y * k, p.Box.Width * k, p.Box.Height * k)
-                If p.Picture IsNot Nothing Then g.DrawImage(p.Picture, box) : Continue For
-                If p.Shade <> Color.Empty Then
-                    Using b As New SolidBrush(p.Shade) : g.FillRectangle(b, box) : End Using
-                End If
-                If p.Border Then g.DrawRectangle(Pens.Black, box.X, box.Y, box.Width, box.Height)
-                ' the text is clipped to its box, less a margin on either side
-                Dim inner As New RectangleF(box.X + 40 * k, box.Y, box.Width - 80 * k, box.Height)
-                If inner.Width <= 0 Then Continue For
-                Using f As New Font(p.FontName, p.FontSize, If(p.Bold, FontStyle.Bold, FontStyle.Regular), GraphicsUnit.Point),
-                      sf As New StringFormat With {.Alignment = p.Align, .LineAlignment = p.VAlign, .FormatFlags = StringFormatFlags.NoWrap}
-                    g.DrawString(p.Text, f, Brushes.Black, inner, sf)
-                End Using
-            Next
-        End Sub
+        ''' <summary>
+        ''' A page as a picture at 96 dpi times scale: a white sheet with each piece in its box, the
+        ''' text clipped to its box less a margin on either side.
+        ''' </summary>
+        Private Function PageImage(page As Integer, scale As Single) As Bitmap
+            Const k As Single = 96 / 1440.0F
+            Dim bmp As New Bitmap(CInt(PageWidth * k * scale), CInt(PageHeight * k * scale))
+            Using g = Graphics.FromImage(bmp)
+                g.Clear(Color.White)
+                g.ScaleTransform(scale, scale)
+                For Each p In If(page >= 1 AndAlso page <= mPages.Count, mPages(page - 1), New List(Of Piece))
+                    Dim box As New RectangleF(p.Box.X * k, p.Box.Y * k, p.Box.Width * k, p.Box.Height * k)
+                    If p.Picture IsNot Nothing Then g.DrawImage(p.Picture, box) : Continue For
+                    If p.Shade <> Color.Empty Then
+                        Using b As New SolidBrush(p.Shade) : g.FillRectangle(b, box) : End Using
+                    End If
+                    If p.Border Then g.DrawRectangle(Pens.Black, box.X, box.Y, box.Width, box.Height)
+                    Dim inner As New RectangleF(box.X + 40 * k, box.Y, box.Width - 80 * k, box.Height)
+                    If inner.Width <= 0 Then Continue For
+                    Using f As New Font(p.FontName, p.FontSize, If(p.Bold, FontStyle.Bold, FontStyle.Regular), GraphicsUnit.Point),
+                          sf As New StringFormat With {.Alignment = p.Align, .LineAlignment = p.VAlign, .FormatFlags = StringFormatFlags.NoWrap}
+                        g.DrawString(p.Text, f, Brushes.Black, inner, sf)
+                    End Using
+                Next
+            End Using
+            Return bmp
+        End Function
 
         Private ReadOnly Property ZoomScale As Single
             Get
@@ -420,15 +431,12 @@ Namespace AxVSPrinter8Lib
             Invalidate()
         End Sub
 
-        ''' <summary>Shows PreviewPage on a white sheet, scaled by Zoom.</summary>
+        ''' <summary>Shows PreviewPage scaled by Zoom: the page drawn at 100%, so the text keeps the widths it was laid out with.</summary>
         Protected Overrides Sub OnPaint(e As PaintEventArgs)
             MyBase.OnPaint(e)
             Dim g = e.Graphics
             g.TranslateTransform(AutoScrollPosition.X + 10, AutoScrollPosition.Y + 10)
-            ' the page drawn at 100%, then scaled as a picture, so the text keeps the widths it was laid out with
-            Using bmp As New Bitmap(PageWidth * 96 \ 1440, PageHeight * 96 \ 1440), pg = Graphics.FromImage(bmp)
-                pg.Clear(Color.White)
-                DrawPage(pg, mPreviewPage, 96 / 1440.0F)
+            Using bmp = PageImage(mPreviewPage, 1)
                 g.DrawImage(bmp, 0, 0, bmp.Width * mZoom / 100.0F, bmp.Height * mZoom / 100.0F)
             End Using
         End Sub
