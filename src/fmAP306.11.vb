@@ -99,7 +99,7 @@ Partial Public Class fmAP306
 
                 vHeader = vKPName & "(" & vKPType & ")"
                 For I = 1 To vDateDiff
-                    vHeader = vHeader & "#" & ValFS(Format(I, "DD"))
+                    vHeader = vHeader & "#" & ValFS(Format(I, "00"))
                 Next
                 vHeader = vHeader & "#" & bmBase._T("合計", "") & "#" & bmBase._T("平均", "") & ";"
                 .AddTable(vFieldList, vHeader, " ", Yellow, " ", " ")

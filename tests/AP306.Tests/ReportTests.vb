@@ -101,6 +101,7 @@ Public Class ReportTests
         Dim all = Report(Sub(f) Click(f.cmdPrintK))
         Assert.Equal(3, all.Rows.Where(Function(x) x(0).EndsWith(")") AndAlso x(0).Contains("(K")).Count())
         Assert.Equal("600", all.Rows.SkipWhile(Function(x) x(0) <> "飲料(K2)").First(Function(x) x(0) = "晚餐")(4))
+        Assert.Equal({"1", "2", "3"}, all.Row("飲料(K2)").Skip(1).Take(3))
         Dim one = Report(Sub(f) Click(f.cmdPrintK),
                          Function(frm)
                              If TypeOf frm Is frmSure Then frm.DialogResult = DialogResult.Yes : Return True
