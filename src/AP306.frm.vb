@@ -104,7 +104,7 @@ Partial Public Class fmAP306
             ' either character would split the row.
             .TableSep = "#;"
             .TextAlign = CType(8, VSPrinter8Lib.TextAlignSettings)
-            .CtlText = "(_T(實到量 = 生產+轉入-轉出, 報廢 = 不良+下架))"
+            .CtlText = "(" & _T("實到量 = 生產+轉入-轉出, 報廢 = 不良+下架", "") & ")"
             .TextAlign = CType(7, VSPrinter8Lib.TextAlignSettings)
             .Paragraph = _T("統計期間", "") & " : " & StartDate & _T(" 至 ", "") & EndDate
             fpt.AddFGLine(_T("統計期間", "") & ": " & StartDate & _T(" 至 ", "") & EndDate)
@@ -277,9 +277,9 @@ Partial Public Class fmAP306
                     rsP = goFC.Execute(vSQL, 0)
                     ' The category header row is printed only when MenuType has a row for this
                     ' type number.
+                    svTypeNo = TypeNo
                     If Not rsP.EOF Then
                         sKPName = rsP("TypeName") & ""
-                        svTypeNo = TypeNo
                         .AddTable(sSum1, sSum2, "  (類別:" & sKPName & ")", Color.Yellow, Color.Cyan, True)
                     End If
                 End If
@@ -384,6 +384,18 @@ Partial Public Class fmAP306
                     GItem = ValFS(rsD("GQty") & "")
                     InItem = ValFS(rsD("Inqty") & "")
                     sBase = ProdQty + InItem - OutItem
+                    vSQL = "SELECT Sum(Qty) as SumBadQty "
+                    vSQL = vSQL & " From PRODI "
+                    vSQL = vSQL & " Where ItemName = " & QuotStr(ItemName, False)
+                    vSQL = vSQL & "  and OPDate >= " & goFC.QuotDate(StartDate)
+                    vSQL = vSQL & "  and OPDate <= " & goFC.QuotDate(EndDate)
+                    ' PRODI rows with PriceType '4' in the period are summed as the item's bad
+                    ' quantity, which the SP rate below uses.
+                    vSQL = vSQL & "  and PriceType = '4' "
+                    rsP = goFC.Execute(vSQL, 0)
+                    If Not rsP.EOF Then
+                        BadQty = ValFS(rsP("SumBadQty") & "")
+                    End If
                     If gvCustApp = "SP" Then
                         If sBase = 0 Then
                             TRate = 0
@@ -424,18 +436,6 @@ Partial Public Class fmAP306
                     Else
                         ShipQty = ValFS(rsP("TQty") & "")
                         ShipAmt = ValFS(rsP("TAmt") & "")
-                    End If
-                    vSQL = "SELECT Sum(Qty) as SumBadQty "
-                    vSQL = vSQL & " From PRODI "
-                    vSQL = vSQL & " Where ItemName = " & QuotStr(ItemName, False)
-                    vSQL = vSQL & "  and OPDate >= " & goFC.QuotDate(StartDate)
-                    vSQL = vSQL & "  and OPDate <= " & goFC.QuotDate(EndDate)
-                    ' PRODI rows with PriceType '4' in the period are summed as the item's bad
-                    ' quantity.
-                    vSQL = vSQL & "  and PriceType = '4' "
-                    rsP = goFC.Execute(vSQL, 0)
-                    If Not rsP.EOF Then
-                        BadQty = ValFS(rsP("SumBadQty") & "")
                     End If
 
                     FileLine = ItemName & "#"

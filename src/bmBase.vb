@@ -81,28 +81,24 @@ Public Module bmBase
         Return If(AscW(pc) > 255, 2, 1)
     End Function
 
-    ''' <summary>The leftmost characters of a text that fit in piWidth display columns.</summary>
-    Public Function LeftFS(ByVal psText As String, ByVal piWidth As Integer) As String
-        Dim liWidth As Integer = 0, liLen As Integer = 0
-        For Each lc In psText & ""
-            liWidth += CharWidth(lc)
-            If liWidth > piWidth Then Exit For
-            liLen += 1
-        Next
-        Return Left(psText & "", liLen)
+    ''' <summary>The first piLen characters of a text ("交易餘額350" gives "交易餘額" for 4).</summary>
+    Public Function LeftFS(ByVal psText As String, ByVal piLen As Integer) As String
+        Return Left(psText & "", piLen)
     End Function
 
-    ''' <summary>The rightmost characters of a text that fit in piWidth display columns.</summary>
-    Public Function RightFS(ByVal psText As String, ByVal piWidth As Integer) As String
-        Return StrReverse(LeftFS(StrReverse(psText & ""), piWidth))
+    ''' <summary>The last piLen characters of a text.</summary>
+    Public Function RightFS(ByVal psText As String, ByVal piLen As Integer) As String
+        Return Right(psText & "", piLen)
     End Function
 
     ''' <summary>The text cut or padded with spaces to exactly piWidth display columns.</summary>
     Public Function FixLenLeft(ByVal psText As String, ByVal piWidth As Integer) As String
-        Dim lsText As String = LeftFS(psText, piWidth)
+        Dim lsText As String = ""
         Dim liWidth As Integer = 0
-        For Each lc In lsText
+        For Each lc In psText & ""
+            If liWidth + CharWidth(lc) > piWidth Then Exit For
             liWidth += CharWidth(lc)
+            lsText &= lc
         Next
         Return lsText & Space(piWidth - liWidth)
     End Function

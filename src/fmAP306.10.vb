@@ -132,7 +132,7 @@ Partial Public Class fmAP306
                 RS = goFC.Execute(vSQL)
                 Do While Not RS.EOF
                     vOPDate = RS("OPDate") & ""
-                    If vOPDate <> "" Then vOPDate = FormatFS(vOPDate, "YYYY/MM/DD")
+                    If vOPDate <> "" Then vOPDate = FormatFS(vOPDate, gCalendar)
                     vAmt = ValFS(RS("SumAmt") & "")
                     j = fgReport2.FindRow(vOPDate, 2, 0)
                     If j > 1 Then
@@ -160,7 +160,7 @@ Partial Public Class fmAP306
         vSumCust = 0
         Do While Not RS.EOF
             vOPDate = RS("OPDate") & ""
-            vOPDate = FormatFS(vOPDate, "YYYY/MM/DD")
+            vOPDate = FormatFS(vOPDate, gCalendar)
             vCustTotal = ValFS(RS("CustTotal") & "")
 
             ' A day whose checks carry no customer count falls back to the number of checks, e.g.

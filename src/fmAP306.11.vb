@@ -124,7 +124,7 @@ Partial Public Class fmAP306
                     vTimeE = rs("TimeE") & ""
                     C = 0 : vSumAmtD = 0 : vSumAmtM = 0 : vSubTotalAmt = 0
                     vLine = vRptTimeName
-                    vOPDate = bmBase.CVDate(vDateB)
+                    vOPDate = bmBase.CVDate(IIf(vDateB < vDateE, vDateB, vDateE))
                     For I = 1 To vDateDiff
                         vAmt = 0
                         CalcTimeKPType(vOPDate, vTimeB, vTimeE, vKPType, vAmt)
@@ -171,6 +171,7 @@ ExitPath:
         On Error Resume Next
         Cursor = Cursors.Default
         Me.Enabled = True
+        frm.Dispose()
         Exit Sub
 ErrProc:
         ErrorProc("cmdPrintK_Click")

@@ -87,7 +87,7 @@ ErrHand:
         Dim cTAmt, cBal As Object
         Dim iTPoint As Object
 
-        oPrt.fvHeader = _T("IC卡交易統計表(卡別)")
+        oPrt.fvHeader = _T("IC卡交易月報表")
         oPrt.ResetPage(MREPORT_SVDeductAmt)
 
         With oPrt.vsp
@@ -207,6 +207,7 @@ ErrHand:
 
 ExitProc:
         On Error Resume Next
+        oPrt.Dispose()
 
         Exit Sub
 ErrHand:
@@ -356,7 +357,7 @@ ErrHand:
 
 ExitProc:
         On Error Resume Next
-
+        oPrt.Dispose()
         Exit Sub
 ErrHand:
         ErrorProc("cmdICCard_Click")

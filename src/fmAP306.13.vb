@@ -146,7 +146,7 @@ Partial Public Class fmAP306
             .FontBold = True
             .FontSize = 12
             .Paragraph = _T("餘額總計: ", "") & SumIcAmt
-            prints.AddFGLine(_T("IC卡交易總計:", ""))
+            prints.AddFGLine(_T("IC卡交易總計:", "") & SumIcAmt)
             .EndDoc()
         End With
 

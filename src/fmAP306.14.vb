@@ -28,7 +28,7 @@ Partial Public Class fmAP306
             Dim sRow As String, sHead As String, sTmp As String
             ' Whenever the start date is the 1st, the title shows only the month, whatever the end
             ' date is.
-            If ValFS(Format(dDateB, "d")) = 1 Then
+            If ValFS(Format(dDateB, "%d")) = 1 Then
                 sTmp = "分區營業月報表" & FormatFS(dDateB, "M") & "月份"
             Else
                 sTmp = "分區營業月報表" & FormatFS(dDateB, "YYYYMMDD") & "-" & FormatFS(dDateE, "YYYYMMDD")
@@ -79,7 +79,7 @@ Partial Public Class fmAP306
                 .SpaceBefore = 95
 
                 .TextAlign = 6 '靠左
-                If ValFS(Format(dDateB, "d")) = 1 Then
+                If ValFS(Format(dDateB, "%d")) = 1 Then
                     sTmp = "統計日期：" & FormatFS(dDateB, "M") & "月份"
                     sTmp = sTmp & " 店代號: " & gStoreID
                 Else
@@ -286,8 +286,8 @@ Partial Public Class fmAP306
                     dTTreat = 0
                 Loop
 
-                ' This pass uses the empty area key. Its 其它 heading prints only when the first day
-                ' has tables.
+                ' This pass uses the empty area key. Its 其它 heading prints before the first day that
+                ' has tables; days without tables are skipped.
                 sConTbl = ""
                 dDate1 = CVDate(dDateB)
                 Do While dDate1 <= dDateE
@@ -300,8 +300,8 @@ Partial Public Class fmAP306
                         , dPay1, dPay2, dPay3, dExtraAmt, dTmp2, dPay4 _
                         )
 
-                    If iTakeNo = 0 Then GoTo NextT1
-                    If dDate1 = dDateB Then
+                    If iTakeNo = 0 Then GoTo NextDayT1
+                    If iTTakeNo = 0 Then
                         .TextAlign = 6 '靠左
                         .Paragraph = ""
                         .FontSize = 12
@@ -309,7 +309,7 @@ Partial Public Class fmAP306
                         .Paragraph = sTmp
                         frm.AddFGLine(sTmp)
                         .TextAlign = 7 '靠右
-                        .AddTable(sRow, sHead, sTmp, Color.Yellow, , True)
+                        .AddTable(sRow, sHead, , Color.Yellow)
                         frm.AddFGLine(sHead)
                     End If
 
@@ -352,13 +352,12 @@ Partial Public Class fmAP306
                     sTmp = sTmp & FormatFS(dPay3, "#,##0") & "|"
                     sTmp = sTmp & FormatFS(dPay4, "#,##0") & "|"
                     sTmp = sTmp & FormatFS(dTreat, "#,##0") & ";"
-                    If sConTbl = "" Then
-                    Else
-                        .AddTable(sRow, sHead, sTmp, Color.Yellow, , True)
-                        frm.AddFGLine(sTmp)
-                    End If
+                    .AddTable(sRow, sHead, sTmp, Color.Yellow, , True)
+                    frm.AddFGLine(sTmp)
+NextDayT1:
                     dDate1 = DateAdd(DateInterval.Day, 1, dDate1)
                 Loop
+                If iTTakeNo = 0 Then GoTo NextT1
 
                 sTmp = "合計|"
                 sTmp = sTmp & iTTakeNo & "|"
@@ -381,8 +380,8 @@ Partial Public Class fmAP306
                 .AddTable(sRow, sHead, sTmp, Color.Yellow, , True)
                 frm.AddFGLine(sTmp)
 NextT1:
-                ' Whatever the 其它 pass accumulated is added to the grand total, including when the
-                ' jump out of the day loop skips its subtotal line.
+                ' Whatever the 其它 pass accumulated is added to the grand total. When no day has
+                ' tables, the jump here skips its subtotal line and adds zeros.
                 iTTTakeNo = iTTTakeNo + iTTakeNo
                 iTTGuestNo = iTTGuestNo + dTGuestNo
                 dTTSaleAmt = dTTSaleAmt + dTSaleAmt
@@ -405,7 +404,7 @@ NextT1:
                 .CurrentY = .CurrentY + 500
                 .TextAlign = 6 '靠左
                 .FontSize = 12
-                If ValFS(Format(dDateB, "d")) = 1 Then
+                If ValFS(Format(dDateB, "%d")) = 1 Then
                     sTmp = _T("統計日期：") & FormatFS(dDateB, "M") & _T("月份")
                     sTmp = sTmp & _T(" 店代號: ") & gStoreID
                 Else

@@ -26,9 +26,8 @@ Partial Public Class fmAP306
         Dim vItem As Object
         Dim vQty As Object
 
-        ' Both values are the raw text box strings, so this is a text comparison. It orders dates
-        ' correctly only when both are typed in the same fixed-width form.
-        If vDateE < vDateB Then
+        ' Both values are the raw text box strings, compared as dates.
+        If CVDate(vDateE) < CVDate(vDateB) Then
             mMsg = _T("結束日期比開始日期大, 請檢查")
             frmMsg.ShowMsg(mMsg, "", False)
             Exit Sub

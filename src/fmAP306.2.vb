@@ -120,6 +120,8 @@ ErrHand:
         Exit Sub
 ErrHand:
         ErrorProc("initForm")
+        Me.Cursor = Cursors.Default
+        C1SizerLight1.Enabled = True
         Exit Sub
         Resume Next
     End Sub

@@ -173,8 +173,8 @@ Partial Public Class fmAP306
 
         '客單價
         If pvCustTotal > 0 Then
-            ' Math.Round rounds halves to even by default, so 125 / 50 = 2.5 gives 2.
-            pvCustAvgAmt = Math.Round(pvSalesAmt / pvCustTotal)  '四捨五入
+            ' Halves round up, so 125 / 50 = 2.5 gives 3.
+            pvCustAvgAmt = Math.Round(pvSalesAmt / pvCustTotal, MidpointRounding.AwayFromZero)  '四捨五入
         Else
             pvCustAvgAmt = 0
         End If

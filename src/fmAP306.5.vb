@@ -333,11 +333,11 @@ Partial Public Class fmAP306
 
          .EndDoc()
       End With
-      Me.Cursor = Cursors.Default
 ErrorExit:
       On Error Resume Next
-      ' Resume Next keeps a failing Close from going back into the error handler.
-      lfrm.Close()
+      Me.Cursor = Cursors.Default
+      ' Resume Next keeps a failing Dispose from going back into the error handler.
+      lfrm.Dispose()
       Return
 
 ErrorHandler:

@@ -138,12 +138,10 @@ Partial Public Class fmAP306
             .EndDoc()
         End With
 
-        Me.Cursor = Cursors.Default
-
 SubExit:
-        ' Resume Next keeps a failing Close from jumping back to SubErr; the form is closed on
-        ' both the normal and error paths.
-        On Error Resume Next : fRpt.Close()
+        ' Resume Next keeps a failing Dispose from jumping back to SubErr; the cursor is reset and
+        ' the form, never shown, is disposed on both the normal and error paths.
+        On Error Resume Next : Me.Cursor = Cursors.Default : fRpt.Dispose()
         Exit Sub
 
 SubErr:
@@ -334,19 +332,18 @@ SubErr:
 
 
         Dim t As Integer
-        t = VB.Month(CDate(psDateB))
+        ' Months counted from year 0, so a December start is one month before January.
+        t = VB.Year(CDate(psDateB)) * 12 + VB.Month(CDate(psDateB))
 
-        ' Only month numbers are compared, not years, so a start in the same month of any year
-        ' writes ME.html.
-        If DateTime.Now.Month = t Then
+        ' A start in this month of this year writes ME.html.
+        If DateTime.Now.Year * 12 + DateTime.Now.Month = t Then
             'Trans to ME
             If Not ConvUTF8Html(gWorkDir & "\ReportUp.html", App.Path & "\ME.html") Then
                 msg = _T("檔案轉換作業失敗")
             End If
         End If
-        ' For December, t + 1 is 13, which no month equals, so a December start never writes
-        ' ML.html.
-        If DateTime.Now.Month = t + 1 Then
+        ' A start in last month writes ML.html.
+        If DateTime.Now.Year * 12 + DateTime.Now.Month = t + 1 Then
             'Trans to ML
             If Not ConvUTF8Html(gWorkDir & "\ReportUp.html", App.Path & "\ML.html") Then
                 msg = _T("檔案轉換作業失敗")
@@ -356,6 +353,7 @@ SubErr:
 
 SubExit:
         On Error Resume Next
+        If msg <> "" Then frmMsg.ShowMsg(msg, "", False)
         'End of process
         Exit Sub
 SubErr:

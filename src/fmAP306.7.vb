@@ -307,7 +307,7 @@ Partial Public Class fmAP306
                 lcHeader = ""
                 lcHeader = lcHeader & lcTemp & "#"
                 lcHeader = lcHeader & lcSumQty & "#"
-                lcHeader = lcHeader & FormatFS(liTempAmt, gAmtFmt) & "#"
+                lcHeader = lcHeader & FormatFS(liTempAmt, gAmtFmt) & ";"
 
                 .AddTable(I, J, lcHeader, "", "", True)
                 loPrt.AddFGLine(lcHeader)
@@ -565,8 +565,8 @@ Partial Public Class fmAP306
 EXIT_Print:
         ' Errors are ignored from here on, so leaving after an error cannot raise again.
         On Error Resume Next
-        Exit Sub
         loPrt.Dispose()
+        Exit Sub
 ErrProc:
         ErrorProc("cmdPrint1_Click")
         GoTo EXIT_Print

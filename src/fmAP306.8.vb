@@ -178,6 +178,8 @@ Partial Public Class fmAP306
         bmADODB.vSQL = bmADODB.vSQL & "   AND i.RefKPType <> '' "
         ' Items whose name starts with the expense label are counted only in the expense column.
         bmADODB.vSQL = bmADODB.vSQL & "  AND Not ItemName like " & bmBase.QuotStr(bmBase._T("支出", "") & "%", False)
+        ' IC deductions are counted only in the MREPORT_SVDeductAmt column.
+        bmADODB.vSQL = bmADODB.vSQL & "   AND i.itemname <> " & bmBase.QuotStr(bmBase._T("IC抵扣", ""), False)
         bmADODB.vSQL = bmADODB.vSQL & "   And c.OPDate >= " & FitsDB.goFC.QuotDate(pvDateB)
         bmADODB.vSQL = bmADODB.vSQL & "   And c.OPDate <= " & FitsDB.goFC.QuotDate(pvDateE)
         bmADODB.vSQL = bmADODB.vSQL & "  GROUP BY c.OPDate"
@@ -381,7 +383,7 @@ Partial Public Class fmAP306
         '合計單一顧客消費，須重新計算
         '消費總額 / 消費總數
         '2010/05/11
-        fgMReport.Item(fgMReport.Rows - 1, 16) = "" & Int(bmBase.ValFS((fgMReport.Item(fgMReport.Rows - 1, 7) / fgMReport.Item(fgMReport.Rows - 1, MREPORT_CustCount))))
+        If bmBase.ValFS(fgMReport.Item(fgMReport.Rows - 1, MREPORT_CustCount)) > 0 Then fgMReport.Item(fgMReport.Rows - 1, 16) = "" & Int(bmBase.ValFS((fgMReport.Item(fgMReport.Rows - 1, 7) / fgMReport.Item(fgMReport.Rows - 1, MREPORT_CustCount))))
 Exit_Flag:
         ' Any error skips all the remaining steps, so the grid can be left partly filled.
         On Error Resume Next

@@ -131,9 +131,9 @@ Partial Public Class fmAP306
         Dim vShare As Object
         ' The share row holds each category's month total less its share of the month's discount,
         ' where share = Int(discount * category / sales total + 0.5). For example, a discount of
-        ' 100 on sales of 1000 gives a category of 300 a share of 30, shown as 270. Only category
-        ' columns 2 to Cols-6 are shared here.
-        For iCol = 2 To fgTmp.Cols - 6
+        ' 100 on sales of 1000 gives a category of 300 a share of 30, shown as 270. The category
+        ' columns 2 to Cols-6 and other departments (Cols-5) are shared here.
+        For iCol = 2 To fgTmp.Cols - 5
             dLast = bmBase.ValFS(CStr(fgTmp(fgTmp.Rows - 2, iCol)))
             If dTTL = 0 Then
                 vShare = 0
@@ -162,7 +162,7 @@ Partial Public Class fmAP306
             Next
         End If
 
-        If fgTmp.Rows <= 1 Then
+        If fgTmp.Rows <= 3 Then
             s1 = bmBase._T("無資料", "")
             frmMsg.ShowMsg(s1, "", False)
         Else
@@ -300,7 +300,7 @@ Partial Public Class fmAP306
                 Else 'Long Rs
 
                     .TextAlign = VSPrinter8Lib.TextAlignSettings.taRightBaseline
-                    j1 = Int(t1 / X1)
+                    j1 = Int(fgTmp.Cols / X1)
                     If fgTmp.Cols Mod X1 > 0 Then j1 = j1 + 1
 
                     If gvProdAPP = "Y" Then
@@ -351,12 +351,9 @@ Partial Public Class fmAP306
                                 If k1 > fgTmp.Cols - 1 Then Exit For
                                 If fgTmp.ColHidden(k1) = True Then Continue For
 
-                                If k1 = iColE Then
-                                    OpMsg = OpMsg & fgTmp(i1, k1) & ";"
-                                Else
-                                    OpMsg = OpMsg & fgTmp(i1, k1) & "#"
-                                End If
+                                OpMsg = OpMsg & "#" & fgTmp(i1, k1)
                             Next
+                            OpMsg = Mid(OpMsg, 2) & ";"
                             .AddTable(vFld, vTitle, OpMsg, " ", " ", True)
                         Next
 

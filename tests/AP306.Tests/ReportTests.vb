@@ -25,17 +25,31 @@ Public Class ReportTests
         Assert.Equal({"信用卡", "1", "1,000"}, r.Row("信用卡").Take(3))
         Assert.Equal({"外送", "1", "940"}, r.Row("外送").Take(3))
         Assert.True(r.Pages >= 2)
+        ' an IC deduction counts only as a stored-value deduction, not also as a markdown
+        Dim ic = Run("2026/09/01", "2026/09/01", Sub(f) Click(f.cmdPrint1)).Last()
+        Assert.Equal({"0", "100"}, {ic.Row("1(")(5), ic.Row("1(")(10)})
     End Sub
 
     <Fact>
     Public Sub ItemReportS_AllItemsOrPickedTypes()
-        Exec("DELETE FROM PRODRPT", "INSERT INTO PRODRPT (ProdDate, ItemName, Price, Qty, SaleQty, SaleAmt) VALUES ('2026/11/02', '珍奶', 100, 10, 6, 600)")
+        Exec("DELETE FROM PRODRPT", "INSERT INTO PRODRPT (ProdDate, ItemName, Price, Qty, ODQty, SaleQty, SaleAmt) VALUES ('2026/11/02', '珍奶', 100, 10, 4, 6, 600)",
+             "DELETE FROM PRODI", "INSERT INTO PRODI (OPDate, ItemName, Qty, PriceType) VALUES ('2026/11/02', '珍奶', 1, '4')")
         Dim all = Report(Sub(f)
                              f.chkPrintByType.Checked = False
                              Click(f.cmdPrint_S)
                          End Sub)
         Assert.Equal(3, all.Rows.Where(Function(x) x(0) = "宮保雞丁" OrElse x(0) = "珍奶" OrElse x(0) = "小籠包").Count())
         Assert.Equal("600", all.Row("珍奶")(18))
+        Assert.Equal("40%", all.Row("珍奶")(16))
+        bmBK3.gvCustApp = "SP"
+        Try
+            ' SP rates only what was taken off the shelf: (4 - 1 bad) / 10
+            Dim sp = Report(Sub(f) Click(f.cmdPrint_S))
+            Assert.Equal("30%", sp.Row("珍奶")(16))
+        Finally
+            bmBK3.gvCustApp = ""
+            Exec("DELETE FROM PRODRPT", "DELETE FROM PRODI")
+        End Try
         Dim picked = Report(Sub(f)
                                 f.chkPrintByType.Checked = True
                                 Click(f.cmdPrint_S)
@@ -66,6 +80,13 @@ Public Class ReportTests
         IO.File.Delete(IO.Path.Combine(App.Path, "ME.html"))
         Run(Format(first, "yyyy/MM/dd"), Format(first, "yyyy/MM/dd"), Sub(f) Click(f.cmdPrintH))
         Assert.Contains("<meta charset=""utf-8"">", IO.File.ReadAllText(IO.Path.Combine(App.Path, "ME.html")))
+        ' last month (also over the year end) writes ML.html; this month of another year no ME.html
+        IO.File.Delete(IO.Path.Combine(App.Path, "ML.html"))
+        Run(Format(first.AddMonths(-1), "yyyy/MM/dd"), Format(first.AddMonths(-1), "yyyy/MM/dd"), Sub(f) Click(f.cmdPrintH))
+        Assert.True(IO.File.Exists(IO.Path.Combine(App.Path, "ML.html")))
+        IO.File.Delete(IO.Path.Combine(App.Path, "ME.html"))
+        Run(Format(first.AddYears(-1), "yyyy/MM/dd"), Format(first.AddYears(-1), "yyyy/MM/dd"), Sub(f) Click(f.cmdPrintH))
+        Assert.False(IO.File.Exists(IO.Path.Combine(App.Path, "ME.html")))
     End Sub
 
     <Fact>
@@ -87,6 +108,17 @@ Public Class ReportTests
         Assert.Equal("合計", r.Rows.First(Function(x) x.Contains("服務費")).Last(Function(c) c <> ""))
         Assert.Equal({"合計", "9", "1,000", "600", "1,000", "260", "2,860"}, r.Row("合計").Take(7))
         Assert.Equal({"35%", "21%", "35%", "9.1%", "100%"}, r.Row("比率").Skip(2).Take(5))
+        ' another calendar format; free items at their price: day 3 has 3 customers and 點心 600 + 30
+        Dim lsCalendar = gCalendar
+        gCalendar = "yyyy-MM-dd"
+        SaveSetting("AP7", "AP301", "chkFreeAmt2", "Y")
+        Try
+            Dim free = Report(Sub(f) Click(f.cmdPrintJ))
+            Assert.Equal({"3", "3", "", "300", "630"}, free.Rows.First(Function(x) x(0) = "3").Take(5))
+        Finally
+            gCalendar = lsCalendar
+            SaveSetting("AP7", "AP301", "chkFreeAmt2", "")
+        End Try
     End Sub
 
     <Fact>
@@ -94,6 +126,16 @@ Public Class ReportTests
         Dim r = Report(Sub(f) Click(f.cmdPrint_U))
         Assert.Equal({"合計", "600", "1000", "1000", "0", "2600", "250", "2350"}, r.Row("合計").Take(8))
         Assert.Equal({"01(日)", "300", "1000", "400"}, r.Row("01(").Take(4))
+        ' 26 departments make 33 columns: three pages of 16, the last with the net revenue
+        Exec("INSERT INTO xxCODE (CodeType, Code, Dscp, Remark) VALUES " & String.Join(", ", Enumerable.Range(1, 23).Select(Function(i) $"('KPTYPE', 'X{i:00}', 'D{i}', 'C')")))
+        Try
+            Assert.Equal(3, Run("2026/09/01", "2026/09/01", Sub(f) Click(f.cmdPrint_U)).Last().Pages)
+        Finally
+            Exec("DELETE FROM xxCODE WHERE CodeType = 'KPTYPE' AND Code LIKE 'X%'")
+        End Try
+        ' the discount (100) is shared over 熱炒 (500) and other departments (200)
+        Dim other = Run("2026/09/01", "2026/09/01", Sub(f) Click(f.cmdPrint_U)).Last()
+        Assert.Equal({"0", "429", "0", "171"}, other.Row("部門業績").Skip(1).Take(4))
     End Sub
 
     <Fact>
@@ -127,6 +169,10 @@ Public Class ReportTests
             Dim refused = Run(range(0), range(1), Sub(f) Click(f.cmdPrint_M))
             Assert.Equal("frmMsg", refused.Single().Form)
         Next
+        ' a check with no table on the second day: the 其它 area, its header, the day and the subtotal
+        Dim other = Run("2026/08/31", "2026/09/01", Sub(f) Click(f.cmdPrint_M)).Last().Rows.SkipWhile(Function(x) x(0) <> "區別:其它").ToList()
+        Assert.Equal({"區別:其它", "日期", "09/01", "合計"}, other.Take(4).Select(Function(x) x(0)))
+        Assert.Equal({"1", "2", "700"}, other(2).Skip(1).Take(3))
     End Sub
 
     <Fact>
@@ -149,5 +195,6 @@ Public Class ReportTests
         Dim balance = Report(Sub(f) Click(f.cmdPrintICBalance))
         Assert.Equal({"V01", "26-11-03", "-300"}, balance.Row("V01").Take(3))
         Assert.Contains(balance.Rows, Function(x) x(0) = "V03")
+        Assert.Equal("IC卡交易總計:200", balance.Rows.Last()(0))
     End Sub
 End Class
