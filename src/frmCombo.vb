@@ -50,15 +50,15 @@ L0:
         End If
 
 
-        ' The description column stays hidden while the dialog is shown. It is shown again only on
-        ' the picked path.
+        ' The description column stays hidden while the dialog is shown. It is shown again whether
+        ' or not an item was picked, for later pick calls on this form.
         fgCode.ColHidden(1) = True
 
         Me.ShowDialog()
+        fgCode.ColHidden(1) = False
         If Not mbPicked Then Exit Function
 
         psPickItem = msF1
-        fgCode.ColHidden(1) = False
         PickF1 = True
 
 L0:

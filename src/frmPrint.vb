@@ -20,10 +20,12 @@ Public Class frmPrint
             'AQ + YYMMDD + xxxx4
             Dim xDate As String, yMsg As String
             xDate = Format(DateTime.Now, "yyMMdd")
-            ' If numbering fails, only a log line is written and the name is still built from xx.
+            ' If numbering fails, the message is logged and shown, and no name is returned.
             If Not goFC.GetNextXXNo("AQ", xDate, xx, "") Then
                 yMsg = _T("取號錯誤", "") & ":AQ/" + xDate
                 WriteLog(yMsg)
+                frmMsg.ShowMsg(yMsg, "", False)
+                GoTo ML_EXT
             End If
             ' The name carries month and day but no year, e.g. "上傳報表_0315_12.html".
             prefix = "上傳報表_" & Format(DateTime.Now, "MMdd")
@@ -164,10 +166,10 @@ ML_ERR:
         cmdPrint.Enabled = False
         Me.Cursor = Cursors.WaitCursor
         vsp.PrintDoc()
-        cmdPrint.Enabled = True
-        Me.Cursor = Cursors.Default
 ML_EXT:
         On Error Resume Next
+        cmdPrint.Enabled = True
+        Me.Cursor = Cursors.Default
         Exit Sub
 ML_ERR:
         ErrorProc("cmdPrint_Click")
@@ -409,6 +411,7 @@ ML_ERR:
         ConvReportFile = True
 ML_EXT:
         On Error Resume Next
+        istream.Close() : ostream.Close()
         Exit Function
 ML_ERR:
         ErrorProc("ConvReportFile")
@@ -437,6 +440,7 @@ ML_ERR:
         ' overwriting any file of that name.
         If yUpMail = "" Then
             xFile = getAQUploadFileName()
+            If xFile = "" Then GoTo ML_EXT
             System.IO.File.Copy(gWorkDir & "\Report.html", App.Path & "\Upload\" + xFile, True)
             yMsg = _T("已轉出", "") & xFile
             frmMsg.ShowMsg(yMsg, "", False)

@@ -17,11 +17,13 @@ Private Function getAQUploadFileName() As String
         ' The number sequence is keyed by yyMMdd, but the name shows only MMdd. For example,
         ' number 5 on Jan 2 gives "上傳報表_0102_5.html".
         sFName = Format(Date.Now, "yyMMdd")
-        ' A failure is only logged, and the file name is still built from liNo.
+        ' A failure is logged and shown, and no file name is returned.
         If FitsDB.goFC.GetNextXXNo("AQ", sFName, liNo, "") = False Then
             Dim sMsg As String
             sMsg = _T("取號錯誤", "") & ":AQ/" & sFName
             WriteLog(sMsg)
+            frmMsg.ShowMsg(sMsg, "", False)
+            GoTo ExitPoint
         End If
         sName = "上傳報表_" & Format(Date.Now, "MMdd")
         sFName = sName & "_" & CStr(liNo) & ".html"
@@ -157,11 +159,11 @@ Private Sub cmdPrint_Click(ByVal eventSender As System.Object, ByVal eventArgs A
     cmdPrint.Enabled = False
     Me.Cursor = Cursors.WaitCursor
     vsp.PrintDoc()
-    cmdPrint.Enabled = True
-    Me.Cursor = Cursors.Default
 
 ExitPoint:
     On Error Resume Next
+    cmdPrint.Enabled = True
+    Me.Cursor = Cursors.Default
     Exit Sub
 ErrorHandler:
     ErrorProc("cmdPrint_Click"): Resume ExitPoint
@@ -347,6 +349,7 @@ Private Function ConvReportFile(ByVal psAnsiFile As String, ByVal psUTF8File As 
     bReturn = True
 ExitPoint:
     On Error Resume Next
+    oSr.Close() : oSw.Close()
     ConvReportFile = bReturn
     Exit Function
 ErrorHandler:
@@ -376,6 +379,7 @@ Private Sub cmdUpload_Click(ByVal eventSender As System.Object, ByVal eventArgs 
     ' mailed.
     If sMailTo = "" Then
         sAQUploadFile = getAQUploadFileName()
+        If sAQUploadFile = "" Then GoTo ExitPoint
         ' Overwrite is on, so a report with the same header replaces the earlier upload.
         System.IO.File.Copy(gWorkDir & "\Report.html", App.Path & "\Upload\" & sAQUploadFile, True)
         sMsg = _T("已轉出", "") & sAQUploadFile

@@ -144,17 +144,22 @@ Public Class ReportTests
         Assert.Equal(3, all.Rows.Where(Function(x) x(0).EndsWith(")") AndAlso x(0).Contains("(K")).Count())
         Assert.Equal("600", all.Rows.SkipWhile(Function(x) x(0) <> "飲料(K2)").First(Function(x) x(0) = "晚餐")(4))
         Assert.Equal({"1", "2", "3"}, all.Row("飲料(K2)").Skip(1).Take(3))
+        Dim combo As frmCombo = Nothing
         Dim one = Report(Sub(f) Click(f.cmdPrintK),
                          Function(frm)
                              If TypeOf frm Is frmSure Then frm.DialogResult = DialogResult.Yes : Return True
                              If TypeOf frm IsNot frmCombo Then Return False
-                             Dim grid = CType(frm, frmCombo).fgCode
+                             combo = CType(frm, frmCombo)
+                             Dim grid = combo.fgCode
                              grid.Row = grid.FindRow("K1", 1, 0)
                              GetType(Control).GetMethod("OnMouseDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(grid, {New MouseEventArgs(MouseButtons.Left, 1, 5, 5 + grid.RowHeight(0) * grid.Row, 0)})
                              Click(grid)
                              Return True
                          End Function)
         Assert.Equal({"熱炒(K1)"}, one.Rows.Where(Function(x) x(0).Contains("(K")).Select(Function(x) x(0)))
+        ' a cancelled PickF1 leaves the picker's description column shown for the next pick
+        Run("2026/11/01", "2026/11/03", Sub(f) combo.PickF1(""))
+        Assert.False(OnUI(Function() combo.fgCode.ColHidden(1)))
         Dim refused = Run("2026/10/01", "2026/11/03", Sub(f) Click(f.cmdPrintK))
         Assert.Contains("frmMsg", refused.Select(Function(s) s.Form))
         Assert.DoesNotContain("frmVSPBlank", refused.Select(Function(s) s.Form))

@@ -100,6 +100,23 @@ Public Class WindowTests
         Assert.Contains("<TD>金額</TD>", Net.WebUtility.HtmlDecode(lsHtml))
         Assert.DoesNotContain("金額;", Net.WebUtility.HtmlDecode(lsHtml))
         Assert.Equal("已轉出折扣統計表.html", seen.Last().Text)
+        ' with no export to convert the upload says so and leaves Report.html closed
+        Dim lsReport = IO.Path.Combine(WorkDir, "Report.html")
+        Dim locked As Boolean
+        Dim failed = Run("2026/11/01", "2026/11/03", Sub(f) Click(f.cmdPrint),
+                         Function(frm)
+                             If TypeOf frm IsNot frmPrint Then Return False
+                             IO.File.Delete(IO.Path.Combine(WorkDir, "ReportUp.html"))
+                             Click(CType(frm, frmPrint).cmdUpload)
+                             Try
+                                 IO.File.Open(lsReport, IO.FileMode.Open, IO.FileAccess.ReadWrite, IO.FileShare.None).Dispose()
+                             Catch ex As IO.IOException
+                                 locked = True
+                             End Try
+                             Return False
+                         End Function)
+        Assert.Equal("檔案轉換作業失敗", failed.Last().Text)
+        Assert.False(locked)
     End Sub
 
     Private Shared Function All(c As Control) As IEnumerable(Of Control)
