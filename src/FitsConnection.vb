@@ -38,7 +38,7 @@ Public Class FitsConnection
         Return New FitsRS(mCnt.Execute(psSQL, piRecAffected))
     End Function
 
-    Private Function ExecuteParams(ByVal psSQL As String, ByVal ParamArray pValues() As Object) As FitsRS
+    Public Function ExecuteParams(ByVal psSQL As String, ByVal ParamArray pValues() As Object) As FitsRS
         Dim lParams As New Dictionary(Of String, Object)
         For i = 0 To pValues.Length - 1
             lParams("@p" & i) = pValues(i)

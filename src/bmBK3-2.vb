@@ -45,23 +45,17 @@ Partial Module bmBK3
                 liRecCount = 0
             End If
             lsStr = loStrm.ReadLine
-            If loStrm.EndOfStream = True Then Exit While
+            If Len(lsStr) < 1 Then Exit While
             liIndex = liIndex + 1
             laryStr = Split(lsStr, ",")
+            Dim lValues As New List(Of Object)
             For liCol = 0 To UBound(laryStr)
                 If Len(laryStr(liCol)) < 1 Then laryStr(liCol) = "NULL"
-                If LeftFS(laryStr(liCol), 1) = "#" Then laryStr(liCol) = Replace(laryStr(liCol), "#", "'")
-                If liCol = 0 Then
-                    lsVal = laryStr(0)
-                Else
-                    lsVal = lsVal & "," & laryStr(liCol)
-                End If
+                If LeftFS(laryStr(liCol), 1) = "#" Then laryStr(liCol) = QuotStr(Mid(laryStr(liCol), 2, Len(laryStr(liCol)) - 2), False)
+                lValues.Add(ImportValue(laryStr(liCol)))
             Next
             liRecCount = liRecCount + 1 '1401005
-            vSQL = "INSERT INTO " & ls_Table
-            vSQL = vSQL & " ( " & lsHdr & " ) "
-            vSQL = vSQL & " Values ( " & lsVal & " ) "
-            FitsDB.goFC.Execute(vSQL, 0)
+            InsertImportRow(ls_Table, lsHdr, lValues)
         End While
         piRecCount = liRecCount 'for create ImportRept
         LoadBK3InvEFile = True
@@ -70,6 +64,7 @@ LoadInvEfile_END:
         loStrm.Close()
         Exit Function
 LoadInvEfile_ERR:
+        LoadBK3InvEFile = False
         lsMsg = "LoadInvEfile_" & lsFNameX & "_ERR> Line: " & liIndex & ", Rec: " & liRecCount
         ErrorProc(lsMsg)
         Resume LoadInvEfile_END
@@ -95,7 +90,7 @@ LoadInvEfile_ERR:
                 Case "1" 'Truncate
                     ldAmt = Int(ldAmt * 10) / 10
                 Case "R" 'Round to Nearest
-                    ldAmt = Int(CDbl(ldAmt) + 0.5)
+                    ldAmt = Int((CDbl(ldAmt) + 0.05) * 10) / 10
                 Case Else 'Round Up
                     ldAmt = Int((CDbl(ldAmt) + 0.05) * 10) / 10
             End Select

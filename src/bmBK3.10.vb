@@ -217,9 +217,10 @@ BAD:
         End If
         lsSend = Chr(&H1B) & "p" & "0" & "2" & Chr(250)
         Call EscP_Text(liPort, lsSend)
-        Call EscP_Close(liPort)
 ErrorHandler:
+        ' The printer is closed on the error path as well.
         On Error Resume Next
+        Call EscP_Close(liPort)
         Exit Sub
 BAD:
         Call ErrorProc("bmBK3_OPENCASHDRAWER_WINDRV")

@@ -64,14 +64,14 @@ Chk0:
         End If
         vStoreID = rs("StoreID") & ""
         vBackField = rs("Remark") & ""
-        ' Accepts the void marker either translated or literal, so bills voided under either
-        ' language setting can be restored.
-        If Left(vBackField, 2) = _T("作廢") Or Left(vBackField, 2) = "作廢" Then
-            vBackField = Mid(vBackField, 3)     '去掉"作廢|"
+        ' Accepts the void marker either translated, of any length, or literal, so bills voided
+        ' under either language setting can be restored.
+        If Left(vBackField, Len(_T("作廢"))) = _T("作廢") Or Left(vBackField, 2) = "作廢" Then
+            vBackField = Mid(vBackField, If(Left(vBackField, Len(_T("作廢"))) = _T("作廢"), Len(_T("作廢")), 2) + 1)     '去掉"作廢"
             vAnS = Split(vBackField, "|")
             ' The backed-up amounts are read by position, so their order must match the order used
             ' when the bill was voided.
-            If UBound(vAnS) < 11 Then
+            If UBound(vAnS) < 12 Then
                 vMsg = _T("OCheck備份欄位數錯誤.無法復原") & vbCrLf & vBackField
                 frmMsg.ShowMsg(vMsg)
                 Exit Function

@@ -21,7 +21,7 @@ Partial Module bmBK3
             ' A section label is written only when the table has rows, so empty tables leave no
             ' section at all.
             WriteText(vItems, pvTxnFile)
-            If RS.WriteToCSV(pvTxnFile) = False Then
+            If RS.WriteToCSV(pvTxnFile, "", True) = False Then
                 GoTo NextStep
             End If
         Else
@@ -39,9 +39,9 @@ Partial Module bmBK3
         RS = goFC.Execute(vSQL)   '20040222
         If Not RS.EOF Then
             WriteText(vItems, pvTxnFile)
-            ' From here on a False result from WriteToCSV is not checked and the backup carries
-            ' on.
-            RS.WriteToCSV(pvTxnFile)
+            ' Each section is added to the file after its label; a failed write ends the backup at
+            ' NextStep with False.
+            If RS.WriteToCSV(pvTxnFile, "", True) = False Then GoTo NextStep
         End If
 
         'MenuType 20081219
@@ -52,7 +52,7 @@ Partial Module bmBK3
         RS = goFC.Execute(vSQL)
         If Not RS.EOF Then
             WriteText(vItems, pvTxnFile)
-            RS.WriteToCSV(pvTxnFile)
+            If RS.WriteToCSV(pvTxnFile, "", True) = False Then GoTo NextStep
         End If
 
         'MenuItem 20061221 - 20080210
@@ -75,7 +75,7 @@ Partial Module bmBK3
         End If
         If Not RS.EOF Then
             WriteText(vItems, pvTxnFile)
-            RS.WriteToCSV(pvTxnFile)
+            If RS.WriteToCSV(pvTxnFile, "", True) = False Then GoTo NextStep
         End If
         ' Restores normal error handling so any later failure goes to Errhand.
         On Error GoTo Errhand
@@ -87,7 +87,7 @@ Partial Module bmBK3
         RS = goFC.Execute(vSQL)
         If Not RS.EOF Then
             WriteText(vItems, pvTxnFile)
-            RS.WriteToCSV(pvTxnFile)
+            If RS.WriteToCSV(pvTxnFile, "", True) = False Then GoTo NextStep
         End If
 
         'MatList 20061221 - 20080222
@@ -98,7 +98,7 @@ Partial Module bmBK3
         RS = goFC.Execute(vSQL)
         If Not RS.EOF Then
             WriteText(vItems, pvTxnFile)
-            RS.WriteToCSV(pvTxnFile)
+            If RS.WriteToCSV(pvTxnFile, "", True) = False Then GoTo NextStep
         End If
 
         'MatUsage 20061221 - 20080222
@@ -109,7 +109,7 @@ Partial Module bmBK3
         RS = goFC.Execute(vSQL)
         If Not RS.EOF Then
             WriteText(vItems, pvTxnFile)
-            RS.WriteToCSV(pvTxnFile)
+            If RS.WriteToCSV(pvTxnFile, "", True) = False Then GoTo NextStep
         End If
 
         '[KPort] - 20080715
@@ -119,7 +119,7 @@ Partial Module bmBK3
         RS = goFC.Execute(vSQL)
         If Not RS.EOF Then
             WriteText(vItems, pvTxnFile)
-            RS.WriteToCSV(pvTxnFile)
+            If RS.WriteToCSV(pvTxnFile, "", True) = False Then GoTo NextStep
         End If
 
         '[Shift] - 20080807
@@ -129,7 +129,7 @@ Partial Module bmBK3
         RS = goFC.Execute(vSQL)
         If Not RS.EOF Then
             WriteText(vItems, pvTxnFile)
-            RS.WriteToCSV(pvTxnFile)
+            If RS.WriteToCSV(pvTxnFile, "", True) = False Then GoTo NextStep
         End If
 
         '[RptTimeSet] - 20080917
@@ -140,7 +140,7 @@ Partial Module bmBK3
         RS = goFC.Execute(vSQL)
         If Not RS.EOF Then
             WriteText(vItems, pvTxnFile)
-            RS.WriteToCSV(pvTxnFile)
+            If RS.WriteToCSV(pvTxnFile, "", True) = False Then GoTo NextStep
         End If
 
         'CodeType 20061219
@@ -150,7 +150,7 @@ Partial Module bmBK3
         RS = goFC.Execute(vSQL)
         If Not RS.EOF Then
             WriteText(vItems, pvTxnFile)
-            RS.WriteToCSV(pvTxnFile)
+            If RS.WriteToCSV(pvTxnFile, "", True) = False Then GoTo NextStep
         End If
 
         'Code 20061219 - 20080218
@@ -160,7 +160,7 @@ Partial Module bmBK3
         RS = goFC.Execute(vSQL)
         If Not RS.EOF Then
             WriteText(vItems, pvTxnFile)
-            RS.WriteToCSV(pvTxnFile)
+            If RS.WriteToCSV(pvTxnFile, "", True) = False Then GoTo NextStep
         End If
 
         'Param 20061219 - 20080220
@@ -171,7 +171,7 @@ Partial Module bmBK3
         RS = goFC.Execute(vSQL)
         If Not RS.EOF Then
             WriteText(vItems, pvTxnFile)
-            RS.WriteToCSV(pvTxnFile)
+            If RS.WriteToCSV(pvTxnFile, "", True) = False Then GoTo NextStep
         End If
 
         ' Reached only when TBLAREA had rows and no error jumped to Errhand.

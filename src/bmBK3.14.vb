@@ -253,6 +253,7 @@ Partial Module bmBK3
         vSQL = vSQL & " WHERE TKValidDate = " & goFC.QuotDate(pvOPDate)
         vSQL = vSQL & "   and StoreID = " & QuotStr(gStoreID)
         vSQL = vSQL & "   and Remark = 'X' "
+        Err.Clear()
         rsTemp = goFC.Execute(vSQL)
         ' Visual Basic And does not short-circuit, so rsTemp.EOF is read even when Err.Number
         ' is nonzero.
@@ -268,6 +269,7 @@ Partial Module bmBK3
         vSQL = vSQL & "From TK_H "
         vSQL = vSQL & " WHERE TKDateS = " & goFC.QuotDate(pvOPDate)
         vSQL = vSQL & "   and StoreID = " & QuotStr(gStoreID)
+        Err.Clear()
         rsTemp = goFC.Execute(vSQL)
         If Not rsTemp.EOF And Err.Number = 0 Then
             Call SaveDDTable(vTABLE_ID, rsTemp, FS)
@@ -284,6 +286,7 @@ Partial Module bmBK3
         vSQL = vSQL & "   and StoreID = " & QuotStr(gStoreID) & ")"
         vSQL = vSQL & "  or ( TKDateU = " & goFC.QuotDate(pvOPDate)
         vSQL = vSQL & "   and UStoreID = " & QuotStr(gStoreID) & ")"
+        Err.Clear()
         rsTemp = goFC.Execute(vSQL)
         If Not rsTemp.EOF And Err.Number = 0 Then
             Call SaveDDTable(vTABLE_ID, rsTemp, FS)
@@ -301,6 +304,7 @@ Partial Module bmBK3
             vSQL = vSQL & " From UCardLog2"
             vSQL = vSQL & " WHERE OPDate = " & goFC.QuotDate(pvOPDate)
             vSQL = vSQL & " ORDER BY RNo"
+            Err.Clear()
             rsTemp = goFC.Execute(vSQL)
             If Not rsTemp.EOF And Err.Number = 0 Then
                 Call SaveDDTable(vTABLE_ID, rsTemp, FS)
@@ -318,6 +322,7 @@ Partial Module bmBK3
             vSQL = vSQL & " From UCardLog"
             vSQL = vSQL & " WHERE OPDate = " & goFC.QuotDate(pvOPDate)
             vSQL = vSQL & " ORDER BY RNo"
+            Err.Clear()
             rsTemp = goFC.Execute(vSQL)
             If Not rsTemp.EOF And Err.Number = 0 Then
                 Call SaveDDTable(vTABLE_ID, rsTemp, FS)
@@ -336,6 +341,7 @@ Partial Module bmBK3
             vSQL = vSQL & " FROM VIPPointI "
             vSQL = vSQL & " WHERE TransDate = " & goFC.QuotDate(pvOPDate)
             vSQL = vSQL & " ORDER BY RNo"
+            Err.Clear()
             rsTemp = goFC.Execute(vSQL)
             If Not rsTemp.EOF Then
                 Call SaveDDTable(vTABLE_ID, rsTemp, FS)
@@ -366,6 +372,7 @@ Partial Module bmBK3
             vSQL = vSQL & " From OSHIFT"
             vSQL = vSQL & " WHERE OPDate = " & goFC.QuotDate(pvOPDate)
             vSQL = vSQL & " ORDER BY RNo"
+            Err.Clear()
             rsTemp = goFC.Execute(vSQL)
             If Not rsTemp.EOF Then
                 Call SaveDDTable(vTABLE_ID, rsTemp, FS)
@@ -393,6 +400,7 @@ Partial Module bmBK3
             vSQL = vSQL & " WHERE OPDate = " & QuotStr(pvOPDate)
             vSQL = vSQL & "   And ListNo < 1 "
             vSQL = vSQL & "   ORDER BY RNo"
+            Err.Clear()
             rsTemp = goFC.Execute(vSQL)
             If Not rsTemp.EOF Then
                 Call SaveDDTable(vTABLE_ID, rsTemp, FS)
@@ -407,6 +415,7 @@ Partial Module bmBK3
             vSQL = vSQL & " From InvE"
             vSQL = vSQL & " WHERE OPDate = " & QuotStr(pvOPDate)
             vSQL = vSQL & "   ORDER BY RNo"
+            Err.Clear()
             rsTemp = goFC.Execute(vSQL)
             If Not rsTemp.EOF Then
                 Call SaveDDTable(vTABLE_ID, rsTemp, FS)

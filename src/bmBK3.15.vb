@@ -275,6 +275,7 @@ ErrHand:
         vSQL = vSQL & "    ON i.RefCheckNo = c.CheckNo "
         vSQL = vSQL & " Where c.OPDate = " & goFC.QuotDate(vOPDate)
         vSQL = vSQL & "   AND c.BillTime <> '' "
+        vSQL = vSQL & "   AND c.DelMark <> 'X' "
         If vShiftID <> "" Then
             vSQL = vSQL & "   AND c.ShiftID = " & QuotStr(vShiftID, False)
         End If
@@ -297,6 +298,7 @@ ErrHand:
         vSQL = vSQL & "    ON i.RefCheckNo = c.CheckNo "
         vSQL = vSQL & " Where c.OPDate = " & goFC.QuotDate(vOPDate)
         vSQL = vSQL & "   AND c.BillTime <> '' "
+        vSQL = vSQL & "   AND c.DelMark <> 'X' "
         vSQL = vSQL & "   AND i.Price < 0 "
         If vShiftID <> "" Then
             vSQL = vSQL & "   AND c.ShiftID = " & QuotStr(vShiftID, False)
@@ -315,6 +317,7 @@ ErrHand:
         vSQL = vSQL & "    ON i.RefCheckNo = c.CheckNo "
         vSQL = vSQL & " Where c.OPDate = " & goFC.QuotDate(vOPDate)
         vSQL = vSQL & "   AND c.BillTime <> '' "
+        vSQL = vSQL & "   AND c.DelMark <> 'X' "
         If vShiftID <> "" Then
             vSQL = vSQL & "   AND c.ShiftID = " & QuotStr(vShiftID, False)
         End If
@@ -333,6 +336,7 @@ ErrHand:
         vSQL = vSQL & "    ON i.RefCheckNo = c.CheckNo "
         vSQL = vSQL & " Where c.OPDate = " & goFC.QuotDate(vOPDate)
         vSQL = vSQL & "   AND c.BillTime <> '' "
+        vSQL = vSQL & "   AND c.DelMark <> 'X' "
         If vShiftID <> "" Then
             vSQL = vSQL & "   AND c.ShiftID = " & QuotStr(vShiftID, False)
         End If

@@ -2,7 +2,7 @@ Partial Module bmBK3
 
 #Region "INIT01-清除作業用資料 ClearTxnData"
     Function ClearTxnData(ByVal pvTxnDate) As Object
-        Dim vActionID As String
+        Dim vActionID As String, lbErr As Boolean
 
         On Error GoTo ErrorHandler
         ClearTxnData = False
@@ -75,7 +75,7 @@ Partial Module bmBK3
         vSQL = vSQL & "  or ( TKDateU = " & goFC.QuotDate(pvTxnDate)
         vSQL = vSQL & "   and UStoreID = " & QuotStr(gStoreID) & ")"
         goFC.Execute(vSQL, vRecAffected)
-        If vRecAffected <= 0 Then WriteLog("TK_I SQL:" & vSQL) : WriteLog("TK_I del:" & vRecAffected)
+        If vRecAffected <= 0 Then WriteLog("TK_I SQL:" & vSQL) Else WriteLog("TK_I del:" & vRecAffected)
         '小白卡使用紀錄檔
         vSQL = "DELETE FROM " & "UCardLog"
         vSQL = vSQL & " WHERE OPDate = " & goFC.QuotDate(pvTxnDate)
@@ -93,14 +93,15 @@ Partial Module bmBK3
         vSQL = vSQL & " WHERE ActionID = " & QuotStr(vActionID)
         goFC.Execute(vSQL, vRecAffected)
 
-        ClearTxnData = True
+        ClearTxnData = Not lbErr
         On Error Resume Next
         Exit Function
 
 ErrorHandler:
         ' Logs the error, then resumes at the statement after the one that failed, so the
-        ' remaining deletes still run.
+        ' remaining deletes still run; the function then returns False.
         ErrorProc("fdBK3_ClearTxnData")
+        lbErr = True
         Resume Next
     End Function
 #End Region

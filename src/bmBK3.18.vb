@@ -205,9 +205,8 @@ ErrorHand:
 
                 vSQL = "UPDATE INVOICE SET DelMark = '' "
                 vSQL = vSQL & " , UpdDate = " & goFC.GetDateString
-                ' The clear matches on RNo, not InvNo, so every invoice row sharing this RNo gets
-                ' its DelMark cleared.
-                vSQL = vSQL & " WHERE RNo = " & vRNo
+                ' The clear matches on the invoice number, so only this invoice is restored.
+                vSQL = vSQL & " WHERE InvNo = " & QuotStr(psInvNo)
                 goFC.Execute(vSQL, vRecAffected)
                 WriteAPLog(App.EXEName, "發票作廢取消", "電子發票號碼:" & psInvNo)
             Else
@@ -240,7 +239,7 @@ ErrorHand:
 
         vSQL = "UPDATE INVOICE SET DelMark = '' "
         vSQL = vSQL & " , UpdDate = " & goFC.GetDateString
-        vSQL = vSQL & " WHERE RNo = " & vRNo
+        vSQL = vSQL & " WHERE InvNo = " & QuotStr(psInvNo)
         goFC.Execute(vSQL, vRecAffected)
         WriteAPLog(App.EXEName, "發票作廢取消", "發票號碼:" & psInvNo)
 
@@ -352,7 +351,7 @@ ErrorHand:
             Else
                 ' The live folder is renamed aside in its own parent before a fresh empty one is
                 ' made. Nothing in the old folder is deleted.
-                My.Computer.FileSystem.RenameDirectory(lsInvE_Dir, "InvE_" & Format(Date.Now, "yyyyMMddhhmm"))
+                My.Computer.FileSystem.RenameDirectory(lsInvE_Dir, "InvE_" & Format(Date.Now, "yyyyMMddHHmm"))
                 If Not MakeDirPath(lsInvE_Dir) Then
                     vMsg = _T("無法建立資料夾:") & lsInvE_Dir
                     frmMsg.ShowMsg(vMsg)

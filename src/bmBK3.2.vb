@@ -194,7 +194,7 @@ Getnext:
         pvPayAmt2 = lcPayAmt2
         pvPayAmt3 = lcPayAmt3
         pvPayAmt4 = lcPayAmt4
-        pvMinAmtAdd = lcCMaddAmt
+        pvMinAmtAdd = lcMinAmtAdd
         pvLiGuan = lcLiGuan
 
 ExitPrc:
@@ -232,6 +232,7 @@ ErrorHand:
             If LeftFS(pvLine, 8) = "TABLECSV" Then
                 lsTableName = Mid(pvLine, 10)
                 liTRows = 0
+                If Not goFC.TableExists(lsTableName) Then Err.Raise(vbObjectError + 1, , "TableName = " & lsTableName)
                 goFC.SQL = "Delete from " & lsTableName & ""
                 Call goFC.ExecuteCMD("", 0)
                 '---讀入第二行Headers
@@ -245,30 +246,26 @@ ErrorHand:
                 For ii = 0 To UBound(ArrLine)
                     If ii = 0 Then lsColNames = ArrLine(0) Else lsColNames = lsColNames & "," & ArrLine(ii)
                 Next
-                pvLine = tw.ReadLine()
-                lineNo = lineNo + 1
+                ' The data rows, if any, are read by the loop, so a table with none is followed
+                ' by the next table's marker line.
+                Continue Do
             End If
 
             '---讀入資料-----------
             ArrLine = Split(pvLine, ",")
+            Dim lValues As New List(Of Object)
             For ii = 0 To UBound(ArrLine)
                 If Len(ArrLine(ii)) < 1 Then
                     ArrLine(ii) = "NULL"
                 End If
+                ' Only the enclosing # marks quote the text; a # inside it stays.
                 If LeftFS(ArrLine(ii), 1) = "#" Then
-                    ArrLine(ii) = Replace(ArrLine(ii), "#", "'")
+                    ArrLine(ii) = QuotStr(Mid(ArrLine(ii), 2, Len(ArrLine(ii)) - 2), False)
                 End If
-                If ii = 0 Then
-                    lsValues = ArrLine(ii)
-                Else
-                    lsValues = lsValues & "," & ArrLine(ii)
-                End If
+                lValues.Add(ImportValue(ArrLine(ii)))
             Next
             liTRows = liTRows + 1
-            lsSQL = "INSERT INTO " & lsTableName
-            lsSQL = lsSQL & " ( " & lsColNames & " ) "
-            lsSQL = lsSQL & " Values ( " & lsValues & " ) "
-            Call goFC.ExecuteCMD(lsSQL, 0)
+            InsertImportRow(lsTableName, lsColNames, lValues)
         Loop
         LoadDDMenu = True
 ExitProc:
@@ -279,7 +276,7 @@ ErrorHand:
         If lineNo < 1 Then
             ErrorProc("LoadDDMenu")
         Else
-            Call WriteLog("lineNo=" & lineNo & ":" & lsSQL)
+            Call WriteLog("lineNo=" & lineNo & ":" & vSQL)
             If pbSilent Then
                 ErrorProc("LoadDDMenu")
                 Resume Next
@@ -604,7 +601,7 @@ ErrorHand:
             '----預設為AP7的service
             lsMailTo = goFC.Param("AP7EMail", "")
             Dim lsMail2 As String = goFC.Param("AP7EMail2", "")
-            If lsMail2 <> "" Then lsMailTo = lsMailTo & lsMail2
+            If lsMail2 <> "" Then lsMailTo = If(lsMailTo = "", lsMail2, lsMailTo & "," & lsMail2)
         End If
         '----置換分隔號/成逗號
         If InStr(lsMailTo, "/", CompareMethod.Text) > 0 Then

@@ -98,6 +98,7 @@ ExitProc:
 
         loMail.Dispose()
         loMail = Nothing
+        loSmtp.Dispose()
         loSmtp = Nothing
         Exit Function
 ErrProc:
@@ -188,6 +189,7 @@ ExitProc:
 
         loMail.Dispose()
         loMail = Nothing
+        loSmtp.Dispose()
         loSmtp = Nothing
         Exit Function
 ErrProc:

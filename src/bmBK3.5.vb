@@ -85,7 +85,12 @@ Partial Module bmBK3
         ' The last number issued in the old batch is passed on so it can be recorded in
         ' InvLast.txt.
         lsNextInv = GetSetting("BK3", "IP", "LastInvNo", "")
-        SetInvNoBE(pvPath, lsNextInv)
+        If Not SetInvNoBE(pvPath, lsNextInv) Then
+            lsMsg = _T("取下一批號碼錯誤, 檔案格式錯誤:" & lsLastFileName, "")
+            WriteLog("CheckInvTerm:" & lsMsg)
+            frmMsg.ShowMsg(lsMsg, "", False)
+            Exit Function
+        End If
         lsMsg = _T("發票換期成功:" & lsCurrTerm, "")
         WriteAPLog(
             App.EXEName, "CheckInvTerm", lsMsg, Nothing)

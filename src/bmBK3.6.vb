@@ -360,7 +360,8 @@ ErrHandle:
             vBakPath = "C:\BK35_SD"
         End If
 
-        If Not DirExists(vBakPath) Then
+        ' An empty BakPath means no backup copy.
+        If vBakPath <> "" AndAlso Not DirExists(vBakPath) Then
             MkDir(vBakPath)
         End If
 

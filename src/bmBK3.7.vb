@@ -31,7 +31,9 @@ Partial Module bmBK3
         vSQL = "Select * from PO_H "
         vSQL = vSQL & " Where OrderNO = " & QuotStr(lvOrderNo, False)
         lFS = goFC.Execute(vSQL, 0)
-        If Not lFS.EOF Then
+        Dim lbFound As Boolean = Not lFS.EOF
+        lFS.Close()
+        If lbFound Then
             If pbOverWrite = True Then
                 vSQL = "Delete from PO_I "
                 vSQL = vSQL & " Where OrderNO = " & QuotStr(lvOrderNo, False)
@@ -44,7 +46,7 @@ Partial Module bmBK3
         lrSTMP1 = New StreamReader(lsFileNameFull, System.Text.Encoding.Default)
         Dim lsFID As String = "", lvValue As String = ""
         Dim lsTmp As String, lsTableName As Object, lsTable As Object, liRec As Integer, lvCreate As Boolean
-        Dim i As Object, lvLine As Object
+        Dim i As Object, lvLine As Object, liRNO As Object = -1
         lsTmp = "" : liRec = 0 : lvReturn = False : lsTableName = "" : lsTable = "" : lvLine = 0
         While lrSTMP1.EndOfStream = False
             lsTmp = lrSTMP1.ReadLine
@@ -65,30 +67,35 @@ Partial Module bmBK3
                 If VB.Len(lsTmp) < 1 Then
                     lsErrMsg = _T("欄位定義行的格式錯誤", "") & ",TableName = " & lsTableName : GoTo Err_Exit
                 End If
-                Dim liRNO As Object = -1
+                liRNO = -1 : lsFID = ""
                 lvArr = Split(lsTmp, ",")
                 For i = 0 To UBound(lvArr)
                     Select Case UCase(lvArr(i))
                         Case "RNO" : liRNO = i
                         Case Else
-                            If i = 0 Then
-                                lsFID = lvArr(0)
+                            If lsFID = "" Then
+                                lsFID = lvArr(i)
                             Else
                                 lsFID = lsFID & "," & lvArr(i)
                             End If
                     End Select
                 Next
-                lsTmp = lrSTMP1.ReadLine : lvLine = lvLine + 1
+                ' The data rows, if any, are read by the loop, so a table with none is followed
+                ' by the next table's marker line.
+                Continue While
             End If
 
             If lsTableName = "" Then Continue While 'Now , Nothing to do
             lvArr = Split(lsTmp, ",")
+            Dim lValues As New List(Of Object)
             For i = 0 To UBound(lvArr)
+                ' The RNO column is left out of the values as it is of the field list.
+                If i = liRNO Then Continue For
                 If VB.Len(lvArr(i)) < 1 Then
                     lvArr(i) = "NULL"
                 End If
                 If LeftFS(lvArr(i), 1) = "#" Then
-                    lvArr(i) = Replace(lvArr(i), "#", "'")
+                    lvArr(i) = QuotStr(VB.Mid(lvArr(i), 2, VB.Len(lvArr(i)) - 2), False)
                 End If
                 Select Case VB.Len(lvArr(i))
                     Case 12 'Date Format
@@ -101,17 +108,10 @@ Partial Module bmBK3
                             End If
                         End If
                 End Select
-                If i = 0 Then
-                    lvValue = lvArr(i)
-                Else
-                    lvValue = lvValue & "," & lvArr(i)
-                End If
+                lValues.Add(ImportValue(lvArr(i)))
             Next
             liRec = liRec + 1
-            vSQL = "INSERT INTO " & lsTableName
-            vSQL = vSQL & " ( " & lsFID & " ) "
-            vSQL = vSQL & " Values ( " & lvValue & " ) "
-            goFC.Execute(vSQL, 0)
+            InsertImportRow(lsTableName, lsFID, lValues)
             DoEvents()
         End While
         lvReturn = True : LoadPOFile = True
@@ -122,6 +122,7 @@ Err_Handler:
         Resume Next
 Err_Exit:
         On Error Resume Next
+        If lsErrMsg <> "" Then WriteLog("LoadPOFile:" & lsErrMsg)
         lrSTMP1.Close()
     End Function
     Public Function LoadBK3DDfile(ByVal psFileName As String, ByRef piRecCount As Integer) As Boolean
@@ -146,7 +147,6 @@ Err_Exit:
             lsTmp = lrSTMP1.ReadLine : liLine = liLine + 1
             If LeftFS(lsTmp, 8) = "TABLECSV" Then
                 lsTableName = VB.Mid(lsTmp, 10)
-                liRec = 0
                 liMNC = 0
                 liFileDateKey = -1 : liUpdDateKey = -1
                 Select Case lsTableName
@@ -169,15 +169,18 @@ Err_Exit:
                         Case "UPDDATE" : liUpdDateKey = i
                     End Select
                 Next
-                lsTmp = lrSTMP1.ReadLine : liLine = liLine + 1
+                ' The data rows, if any, are read by the loop, so a table with none is followed
+                ' by the next table's marker line.
+                Continue While
             End If
             lvArr = Split(lsTmp, ",")
+            Dim lValues As New List(Of Object)
             For i = liMNC To UBound(lvArr)
                 If VB.Len(lvArr(i)) < 1 Then
                     lvArr(i) = "NULL"
                 End If
                 If LeftFS(lvArr(i), 1) = "#" Then
-                    lvArr(i) = Replace(lvArr(i), "#", "'")
+                    lvArr(i) = QuotStr(VB.Mid(lvArr(i), 2, VB.Len(lvArr(i)) - 2), False)
                 End If
                 Select Case VB.Len(lvArr(i))
                     Case 12 'Date Format
@@ -194,17 +197,10 @@ Err_Exit:
                             End Select
                         End If
                 End Select
-                If i = liMNC Then
-                    lsValue = lvArr(i)
-                Else
-                    lsValue = lsValue & "," & lvArr(i)
-                End If
+                lValues.Add(ImportValue(lvArr(i)))
             Next
             liRec = liRec + 1
-            vSQL = "INSERT INTO " & lsTableName
-            vSQL = vSQL & " ( " & lsFID & " ) "
-            vSQL = vSQL & " Values ( " & lsValue & " ) "
-            goFC.Execute(vSQL, 0)
+            InsertImportRow(lsTableName, lsFID, lValues)
         End While
         piRecCount = liRec
         LoadBK3DDfile = True
@@ -238,4 +234,23 @@ Err_Handler:
 Err_Exit:
         If Not lRS Is Nothing Then lRS.Close()
     End Function
+
+    ''' <summary>A value of an import file as a parameter: empty or NULL is NULL, 'text' is the text.</summary>
+    Private Function ImportValue(ByVal psValue As String) As Object
+        If psValue = "" OrElse UCase(psValue) = "NULL" Then Return DBNull.Value
+        Return UnQuot(psValue)
+    End Function
+
+    ''' <summary>
+    ''' Inserts a row of an import file into the table psTable, an existing one, with the column
+    ''' names psFields (comma separated); the values go in as parameters.
+    ''' </summary>
+    Private Sub InsertImportRow(ByVal psTable As String, ByVal psFields As String, ByVal pValues As List(Of Object))
+        If Not goFC.TableExists(psTable) OrElse Not RegularExpressions.Regex.IsMatch(psFields, "^\s*\w+\s*(,\s*\w+\s*)*$") Then
+            Err.Raise(vbObjectError + 1, , "TableName = " & psTable & ", " & psFields)
+        End If
+        vSQL = "INSERT INTO " & psTable & " ( " & psFields & " ) Values ( "
+        vSQL = vSQL & String.Join(",", Enumerable.Range(0, pValues.Count).Select(Function(i) "@p" & i)) & " ) "
+        goFC.ExecuteParams(vSQL, pValues.ToArray())
+    End Sub
 End Module

@@ -161,6 +161,7 @@ Partial Module bmBK3
 
 Finish:
         On Error Resume Next
+        oID.Close()
         Exit Function
 ' An error in any query ends the backup here with False. Files already written for earlier tables
 ' remain.
@@ -448,6 +449,7 @@ ErrorHandler:
         ' reading data.
         vTotSQL = "Select SCTime ,price from MatRpt "
         vTotSQL = vTotSQL & " Where 1 <> 1 "
+        Err.Clear()
         oRS = goFC.Execute(vTotSQL, 0)
 
         ' Only the probe's error should reach this test. No row is read, so any error here means
@@ -482,7 +484,11 @@ ErrorHandler:
             End If
         End If
         Err.Clear()
-        vTotSQL = "Alter Table MATLIST Alter Column MatNo Varchar(24) NULL "
+        If goFC.Dscp = DBType.Postgres Then
+            vTotSQL = "Alter Table matlist Alter Column MatNo TYPE varchar(24) "
+        Else
+            vTotSQL = "Alter Table MATLIST Alter Column MatNo Varchar(24) NULL "
+        End If
         goFC.Execute(vTotSQL, 0)
 
 Finish:

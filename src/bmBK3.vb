@@ -44,8 +44,8 @@ Partial Module bmBK3
             ' stopped.
             vLine = _T("資料行數:") & sKey
             vBuf = Split(sLine, ",")
-            ' Lines with fewer than two comma fields are skipped. Lines whose first field is
-            ' neither PARAM nor CODE are ignored.
+            ' Lines with fewer than two comma fields, or fewer than a PARAM or CODE line needs, are
+            ' skipped. Lines whose first field is neither PARAM nor CODE are ignored.
             If UBound(vBuf) < 1 Then
                 sMsg = _T("無效行號") & sKey & ", Skip:" & sLine
             Else
@@ -56,6 +56,7 @@ Partial Module bmBK3
                         If UBound(vBuf) < 2 Then
                             sMsg = _T("行號") & sKey & _T("格式錯誤:") & sLine
                             WriteLog(sMsg)
+                            Continue While
                         End If
                         vKey = vBuf(1)
                         vValue = vBuf(2)
@@ -71,6 +72,7 @@ Partial Module bmBK3
                         If UBound(vBuf) < 4 Then
                             sMsg = _T("行號") & sKey & _T("格式錯誤:") & sLine
                             WriteLog(sMsg)
+                            Continue While
                         End If
                         vTag2 = vBuf(1) 'CodeType
                         vTag3 = vBuf(2) 'Code

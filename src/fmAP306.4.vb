@@ -106,6 +106,7 @@ Partial Public Class fmAP306
         vSQL = vSQL & "    ON i.RefCheckNo = c.CheckNo "
         vSQL = vSQL & " Where c.OPDate = " & goFC.QuotDate(vOPDate)
         vSQL = vSQL & "   AND c.BillTime <> '' "
+        vSQL = vSQL & "   AND c.DelMark <> 'X' "
         vSQL = vSQL & "   AND i.Price < 0 "
         If vShiftID <> "" Then
             vSQL = vSQL & "   AND c.ShiftID = " & QuotStr(vShiftID, False)
@@ -130,6 +131,7 @@ Partial Public Class fmAP306
         vSQL = vSQL & "    ON i.RefCheckNo = c.CheckNo "
         vSQL = vSQL & " Where c.OPDate = " & goFC.QuotDate(vOPDate)
         vSQL = vSQL & "   AND c.BillTime <> '' "
+        vSQL = vSQL & "   AND c.DelMark <> 'X' "
         If vShiftID <> "" Then
             vSQL = vSQL & "   AND c.ShiftID = " & QuotStr(vShiftID, False)
         End If
@@ -153,6 +155,7 @@ Partial Public Class fmAP306
         vSQL = vSQL & "    ON i.RefCheckNo = c.CheckNo "
         vSQL = vSQL & " Where c.OPDate = " & goFC.QuotDate(vOPDate)
         vSQL = vSQL & "   AND c.BillTime <> '' "
+        vSQL = vSQL & "   AND c.DelMark <> 'X' "
         If vShiftID <> "" Then
             vSQL = vSQL & "   AND c.ShiftID = " & QuotStr(vShiftID, False)
         End If

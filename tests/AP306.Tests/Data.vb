@@ -1,5 +1,5 @@
 ''' <summary>The rows the report tests run on: November 2026, sales on the 1st and 3rd, none on the 2nd; on 2026/09/01 a check
-''' at a table of no area, an item of no listed department and an IC deduction.</summary>
+''' at a table of no area, an item of no listed department and an IC deduction, and a deleted check with an expense.</summary>
 Public Module Data
     Private mLoaded As Boolean
 
@@ -38,10 +38,12 @@ Public Module Data
              "('V02', '2026/11/02', '加值', 500, 5, '儲值500', '2026/11/02 10:00:00'), " &
              "('V03', '2026/10/20', '加值', 200, 2, '交易餘額200', '2026/10/20 10:00:00')",
              "INSERT INTO OCHECK (CheckNo, OPDate, CheckDate, BillTime, CustTotal, OrderAmt, CheckAmt, CashAmt) VALUES ('C901', '2026/09/01', '2026/09/01', '12:00', 2, 700, 600, 600)",
+             "INSERT INTO OCHECK (CheckNo, OPDate, CheckDate, BillTime, DelMark, CustTotal, CheckAmt) VALUES ('C902', '2026/09/01', '2026/09/01', '13:00', 'X', 1, 0)",
              "INSERT INTO ORDERH (OrderPID, CheckNo, TblName, OPDate) VALUES ('P9', 'C901', '外帶', '2026/09/01')",
              "INSERT INTO ORDERI (OPDate, OrderDate, RefCheckNo, RefKPType, TypeNo, ItemNo, ItemName, Price, PriceType, Qty, Amt) VALUES " &
              "('2026/09/01', '2026/09/01', 'C901', 'K1', 1, 1, '宮保雞丁', 250, '1', 2, 500), " &
              "('2026/09/01', '2026/09/01', 'C901', 'K9', 9, 7, '外帶袋', 200, '1', 1, 200), " &
-             "('2026/09/01', '2026/09/01', 'C901', 'K1', 9, 6, 'IC抵扣', -100, '1', 1, -100)")
+             "('2026/09/01', '2026/09/01', 'C901', 'K1', 9, 6, 'IC抵扣', -100, '1', 1, -100), " &
+             "('2026/09/01', '2026/09/01', 'C902', NULL, 9, 8, '支出-雜項', -50, '1', 1, -50)")
     End Sub
 End Module

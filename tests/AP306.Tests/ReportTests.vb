@@ -74,6 +74,8 @@ Public Class ReportTests
     Public Sub MonthReportH_TotalsRefusalAndMonthCopies()
         Dim r = Report(Sub(f) Click(f.cmdPrintH))
         Assert.Equal({"總合計", "2,790", "9"}, r.Row("總合計").Take(3))
+        ' a deleted check's expense is not added back: 600 taken
+        Assert.Equal("600", Run("2026/09/01", "2026/09/01", Sub(f) Click(f.cmdPrintH)).Last().Row("總合計")(1))
         Dim refused = Run("2026/11/03", "2026/11/01", Sub(f) Click(f.cmdPrintH))
         Assert.Equal("結束日期比開始日期大, 請檢查", refused.Single().Text)
         Dim first = New Date(Now.Year, Now.Month, 1)
