@@ -5,8 +5,8 @@ Imports System.Text
 Imports System.Windows.Forms
 Imports C1.Win.C1FlexGrid
 Imports C1.Win.C1FlexGrid.Classic
-Imports bmBase.bmBase
-Imports bmADODB.bmADODB
+Imports AP306.bmBase
+Imports AP306.bmADODB
 Imports ADODB
 
 Partial Module bmBK3

@@ -4,7 +4,6 @@ Option Explicit On
 Imports System.text
 Imports System.IO
 Imports ADODB
-Imports FITS.FitsUtility
 
 Partial Module bmBK3
 

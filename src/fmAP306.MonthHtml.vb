@@ -3,14 +3,6 @@ Option Explicit On
 
 Imports VSPrinter8Lib
 Imports C1.Win.C1FlexGrid
-Imports FitsLib
-Imports FitsLib.StringLib
-Imports FitsLib.ConvertLib
-Imports FitsLib.FileFolderLib
-Imports FitsLib.uDate
-Imports FitsLib.SysDB
-Imports FitsLib.SysSet
-Imports FitsLib.ADODump
 Imports ADODB
 
 Partial Public Class fmAP306

@@ -1,4 +1,3 @@
-Imports RptLibrary
 Imports ADODB
 Imports System.Drawing.Color
 Partial Public Class fmAP306
