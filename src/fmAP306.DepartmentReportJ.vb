@@ -216,7 +216,7 @@ Partial Public Class fmAP306
             Else
                 ' Rounds half up on the amount-per-thousand, e.g. 1234 of 5000 gives Int(246.8 +
                 ' 0.5) = 247 before the division.
-                vRate = Int(vAmt * 1000 / vSumAmt + 0.5) / MREPORT_SVDeductAmt  '#4404
+                vRate = Int(vAmt * 1000 / vSumAmt + 0.5) / 10  '#4404
             End If
             If vRate <> 0 Then
                 fgReport2(fgReport2.Rows - 1, i) = vRate & "%"
@@ -345,9 +345,9 @@ Partial Public Class fmAP306
                 .FontBold = False
                 ' This threshold is >= 16 while the width choice above uses > 16.
                 If fgReport2.Cols >= 16 Then
-                    vFontSize = MREPORT_TotalPrePay
+                    vFontSize = 11
                 Else
-                    vFontSize = MREPORT_ExpenseAmt
+                    vFontSize = 12
                 End If
                 .FontSize = vFontSize
                 .AddTable(vTableFmt, " ", vTable, " ", Color.Yellow, True)
@@ -508,7 +508,7 @@ Partial Public Class fmAP306
                         If vSumAmt <= 0 Then
                             vRate = ""
                         Else
-                            vRate = Int(vAmt * 1000 / vSumAmt + 0.5) / MREPORT_SVDeductAmt  '#4404
+                            vRate = Int(vAmt * 1000 / vSumAmt + 0.5) / 10  '#4404
                         End If
                         sumSum = sumSum + vAmt
                         vData = vDept & "#"

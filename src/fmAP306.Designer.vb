@@ -108,7 +108,7 @@ Partial Class fmAP306
         Me.lblMsg.Margin = New System.Windows.Forms.Padding(4, 0, 4, 0)
         Me.lblMsg.Name = "lblMsg"
         Me.lblMsg.Size = New System.Drawing.Size(400, 35)
-        Me.lblMsg.TabIndex = MREPORT_ExpenseAmt
+        Me.lblMsg.TabIndex = 12
         Me.lblMsg.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
         '
         'lblMode
@@ -118,7 +118,7 @@ Partial Class fmAP306
         Me.lblMode.Location = New System.Drawing.Point(9, 9)
         Me.lblMode.Name = "lblMode"
         Me.lblMode.Size = New System.Drawing.Size(146, 26)
-        Me.lblMode.TabIndex = MREPORT_TotalPrePay
+        Me.lblMode.TabIndex = 11
         Me.lblMode.Text = "lblMode"
         Me.lblMode.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
         '
@@ -127,7 +127,7 @@ Partial Class fmAP306
         Me.cmdExit.Location = New System.Drawing.Point(680, 1)
         Me.cmdExit.Name = "cmdExit"
         Me.cmdExit.Size = New System.Drawing.Size(108, 35)
-        Me.cmdExit.TabIndex = MREPORT_SVDeductAmt
+        Me.cmdExit.TabIndex = 10
         Me.cmdExit.Text = "結束"
         Me.cmdExit.UseVisualStyleBackColor = True
         '
@@ -159,7 +159,7 @@ Partial Class fmAP306
         '
         Me.lblProgID.FlatStyle = System.Windows.Forms.FlatStyle.Popup
         Me.lblProgID.Font = New System.Drawing.Font("Times New Roman", 14.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.lblProgID.Location = New System.Drawing.Point(MREPORT_ExpenseAmt, 9)
+        Me.lblProgID.Location = New System.Drawing.Point(12, 9)
         Me.lblProgID.Name = "lblProgID"
         Me.lblProgID.Size = New System.Drawing.Size(110, 26)
         Me.lblProgID.TabIndex = 1
@@ -204,7 +204,7 @@ Partial Class fmAP306
         Me.TabPage.TabIndex = 3
         Me.TabPage.TabsSpacing = 1
         Me.TabPage.TabStyle = CType(4, C1.Win.C1Command.TabStyleEnum)
-        Me.TabPage.VisualStyleBase = CType(MREPORT_TotalPrePay, C1.Win.C1Command.VisualStyle)
+        Me.TabPage.VisualStyleBase = CType(11, C1.Win.C1Command.VisualStyle)
         '
         'pag1
         '
@@ -437,7 +437,7 @@ Partial Class fmAP306
         '
         Me.txtDateE.BackColor = System.Drawing.Color.FromArgb(CType(CType(192, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
         Me.txtDateE.Font = New System.Drawing.Font("新細明體", 12.0!)
-        Me.txtDateE.Location = New System.Drawing.Point(401, MREPORT_CustCount)
+        Me.txtDateE.Location = New System.Drawing.Point(401, 15)
         Me.txtDateE.Name = "txtDateE"
         Me.txtDateE.ReadOnly = True
         Me.txtDateE.Size = New System.Drawing.Size(114, 27)
@@ -449,7 +449,7 @@ Partial Class fmAP306
         '
         Me.txtDateB.BackColor = System.Drawing.Color.FromArgb(CType(CType(192, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
         Me.txtDateB.Font = New System.Drawing.Font("新細明體", 12.0!)
-        Me.txtDateB.Location = New System.Drawing.Point(254, MREPORT_CustCount)
+        Me.txtDateB.Location = New System.Drawing.Point(254, 15)
         Me.txtDateB.Name = "txtDateB"
         Me.txtDateB.ReadOnly = True
         Me.txtDateB.Size = New System.Drawing.Size(114, 27)
@@ -741,7 +741,7 @@ Partial Class fmAP306
         Me.fgTblArea.ExtendLastCol = True
         Me.fgTblArea.FixedCols = 0
         Me.fgTblArea.GridColorFixed = System.Drawing.SystemColors.ControlDark
-        Me.fgTblArea.Location = New System.Drawing.Point(MREPORT_PosAmt, 219)
+        Me.fgTblArea.Location = New System.Drawing.Point(13, 219)
         Me.fgTblArea.Name = "fgTblArea"
         Me.fgTblArea.NodeClosedPicture = Nothing
         Me.fgTblArea.NodeOpenPicture = Nothing

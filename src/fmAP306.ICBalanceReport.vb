@@ -35,7 +35,7 @@ Partial Public Class fmAP306
         CPrinter = GetSetting("AP7", "KP", "CPrinter", "")
         If prints.IsPrinterInstalled(CPrinter) Then prints.vsp.Device = CPrinter
         prints.fvHeader = _T("IC卡交易餘額表", "")
-        prints.ResetPage(MREPORT_SVDeductAmt, "")
+        prints.ResetPage(10, "")
 
         With prints.vsp
             .TableSep = "#;"

@@ -88,7 +88,7 @@ ErrHand:
         Dim iTPoint As Object
 
         oPrt.fvHeader = _T("IC卡交易月報表")
-        oPrt.ResetPage(MREPORT_SVDeductAmt)
+        oPrt.ResetPage(10)
 
         With oPrt.vsp
             ' Every row string below relies on these separators: "#" ends a column and ";" ends a
@@ -244,7 +244,7 @@ ErrHand:
         Dim iSPoint As Integer = 0
 
         oPrt.fvHeader = _T("IC卡交易統計表(卡別)")
-        oPrt.ResetPage(MREPORT_SVDeductAmt)
+        oPrt.ResetPage(10)
 
         With oPrt.vsp
             .TableSep = "#;"  ' {|Col1|Col2|...; ...}  Col1|Col2|..表明Col1佔1行，Col2佔1行...

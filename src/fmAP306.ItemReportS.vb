@@ -103,9 +103,9 @@ Partial Public Class fmAP306
             ' Within a FileLine, "#" separates cells and ";" ends the row. Item names containing
             ' either character would split the row.
             .TableSep = "#;"
-            .TextAlign = CType(8, VSPrinter8Lib.TextAlignSettings)
+            .TextAlign = VSPrinter8Lib.TextAlignSettings.taLeftBottom
             .CtlText = "(" & _T("實到量 = 生產+轉入-轉出, 報廢 = 不良+下架", "") & ")"
-            .TextAlign = CType(7, VSPrinter8Lib.TextAlignSettings)
+            .TextAlign = VSPrinter8Lib.TextAlignSettings.taJustMiddle
             .Paragraph = _T("統計期間", "") & " : " & StartDate & _T(" 至 ", "") & EndDate
             fpt.AddFGLine(_T("統計期間", "") & ": " & StartDate & _T(" 至 ", "") & EndDate)
             sType = sSelTypeNo
@@ -117,7 +117,7 @@ Partial Public Class fmAP306
             End If
             .CurrentY = .CurrentY + 50
             .FontSize = 8
-            .TextAlign = CType(7, VSPrinter8Lib.TextAlignSettings)
+            .TextAlign = VSPrinter8Lib.TextAlignSettings.taJustMiddle
             ' Both layouts have 21 columns. The column count in sSum1 must match the header count
             ' in sSum2 and the number of fields in every FileLine; otherwise the rows shift.
             If gvCustApp = "SP" Then

@@ -47,8 +47,7 @@ Partial Public Class fmAP306
       End If
 
       Me.Cursor = Cursors.WaitCursor
-      ' The same constant is reused as the gap added to CurrentY under the header row.
-      lfrm.ResetPage(MREPORT_SVDeductAmt, psTmpFile)
+      lfrm.ResetPage(10, psTmpFile)
       lfrm.vsp.StartDoc()
 
       Dim lsColAlign1 As String
@@ -65,10 +64,10 @@ Partial Public Class fmAP306
          .FontSize = 12
          .LineSpacing = 100
          .SpaceBefore = 20
-         .TextAlign = CType(7, VSPrinter8Lib.TextAlignSettings)
+         .TextAlign = VSPrinter8Lib.TextAlignSettings.taJustMiddle
          .Paragraph = _T("TM88月報表 (H)", "")
 
-         .TextAlign = CType(0, VSPrinter8Lib.TextAlignSettings)
+         .TextAlign = VSPrinter8Lib.TextAlignSettings.taLeftTop
          .Paragraph = _T("店名: ", "") & gStoreID
          .Paragraph = _T("期間: ", "") & txtDateB.Text
          .Paragraph = "    - " & txtDateE.Text
@@ -97,7 +96,7 @@ Partial Public Class fmAP306
          .AddTable(lsColAlign1, "", lsColName, "", Color.Yellow, False)
          lfrm.AddFGLine(lsColName)
 
-         .CurrentY = .CurrentY + MREPORT_SVDeductAmt
+         .CurrentY = .CurrentY + 10
          lsColAlign1 = "<900#>1100#>600#>800#>1100;"
          lsColAlign2 = ">900#>1100#>600#>800#>1100;"
       End With

@@ -53,7 +53,7 @@ Partial Public Class fmAP306
         Me.Cursor = Cursors.WaitCursor
 
         'Init VSP
-        fRpt.ResetPage(MREPORT_SVDeductAmt, psTmpFile)
+        fRpt.ResetPage(10, psTmpFile)
 
         fRpt.vsp.StartDoc()
         With fRpt.vsp
@@ -90,9 +90,7 @@ Partial Public Class fmAP306
             ' so the two stay row for row alike.
             .AddTable(psHead, "", psHead2, , Color.Yellow, False)
             fRpt.AddFGLine(psHead2)
-            ' The report-type constant (10) also serves as the gap below the header row, so
-            ' changing it moves both.
-            .CurrentY = .CurrentY + MREPORT_SVDeductAmt
+            .CurrentY = .CurrentY + 10
 
             'KEY
             psHead = "^800#>1100#>700#>1100;"
@@ -222,7 +220,7 @@ SubErr:
 
             .AddTable(psHead, "", psHead2, , Color.Yellow, False)
             fRpt.AddFGLine(psHead2)
-            .CurrentY = .CurrentY + MREPORT_SVDeductAmt
+            .CurrentY = .CurrentY + 10
 
             'KEY
             psHead = "<900#>1100#>600#>800;"

@@ -112,13 +112,13 @@ ErrHand:
 
             '標題
             .CurrentY = .CurrentY + 200
-            .TextAlign = CType(4, VSPrinter8Lib.TextAlignSettings)
+            .TextAlign = VSPrinter8Lib.TextAlignSettings.taLeftMiddle
             .Paragraph = _T("統計期間", "") & " : " & sDateB & _T("至", "") & sDateE
             oFrmPrint.AddFGLine(_T("統計期間", "") & " : " & sDateB & _T("至", "") & sDateE)
             .CurrentY = .CurrentY + 200
             '欄位
             .FontSize = 9
-            .TextAlign = CType(7, VSPrinter8Lib.TextAlignSettings)
+            .TextAlign = VSPrinter8Lib.TextAlignSettings.taJustMiddle
             ' There are twelve widths, one for each title field below. '>' right-aligns a column,
             ' and '#' and ';' must stay the separators set in TableSep.
             sCol = ">760#>580#>600#>720#>1000#>800#"

@@ -91,7 +91,7 @@ Partial Public Class fmAP306
             I = DateDiff("d", pvDateB, vvOPDate) + 1
             ' Amounts are shown as magnitudes. The later formulas do their own adding and
             ' subtracting on these unsigned values.
-            fgMReport.Item(I, 1) = bmBase.FormatFS(Math.Abs(SumAmt), bmBase.gAmtFmt)
+            fgMReport.Item(I, MREPORT_TotalAmt) = bmBase.FormatFS(Math.Abs(SumAmt), bmBase.gAmtFmt)
             rc.MoveNext()
         End While
 
@@ -133,9 +133,9 @@ Partial Public Class fmAP306
                 CustNum = CheckNum
             End If
             fgMReport.Item(I, Me.MREPORT_CustCount) = CustNum & ""
-            fgMReport.Item(I, 6) = bmBase.FormatFS(Math.Abs(vvDiscAmt), bmBase.gAmtFmt)
-            fgMReport.Item(I, 8) = bmBase.FormatFS(Math.Abs(vvTaxAmt), bmBase.gAmtFmt)
-            fgMReport.Item(I, 2) = bmBase.FormatFS(Math.Abs(vvSVAmt), bmBase.gAmtFmt)
+            fgMReport.Item(I, MREPORT_DiscountAmt) = bmBase.FormatFS(Math.Abs(vvDiscAmt), bmBase.gAmtFmt)
+            fgMReport.Item(I, MREPORT_TaxAmt) = bmBase.FormatFS(Math.Abs(vvTaxAmt), bmBase.gAmtFmt)
+            fgMReport.Item(I, MREPORT_ServiceAmt) = bmBase.FormatFS(Math.Abs(vvSVAmt), bmBase.gAmtFmt)
             rc.MoveNext()
         End While
 
@@ -161,7 +161,7 @@ Partial Public Class fmAP306
             ' Cash flow is the billed OrderAmt less the ORDERI amount for that day, e.g. 5,000 -
             ' 4,800 = 200. Unlike the other columns it keeps its sign.
             SumAmt = vvOCAmt - vvODAmt
-            fgMReport.Item(I, 3) = bmBase.FormatFS(SumAmt, bmBase.gAmtFmt)
+            fgMReport.Item(I, MREPORT_DiffOrderAmt) = bmBase.FormatFS(SumAmt, bmBase.gAmtFmt)
         Next
 
         '20120813改為雜支
@@ -190,7 +190,7 @@ Partial Public Class fmAP306
             SumAmt = bmBase.ValFS(rc("SumAmt") & "")
             vvOPDate = rc("OPDate") & ""
             I = DateDiff("d", pvDateB, vvOPDate) + 1
-            fgMReport.Item(I, 5) = bmBase.FormatFS(Math.Abs(SumAmt), bmBase.gAmtFmt)
+            fgMReport.Item(I, MREPORT_TotalSaleAdjust) = bmBase.FormatFS(Math.Abs(SumAmt), bmBase.gAmtFmt)
             rc.MoveNext()
         End While
 
@@ -219,7 +219,7 @@ Partial Public Class fmAP306
             vvOPDate = rc("OPDate") & ""
             I = DateDiff("d", pvDateB, vvOPDate) + 1
             vvOAmt = Math.Abs(SumAmt)
-            fgMReport.Item(I, 9) = bmBase.FormatFS(vvOAmt, bmBase.gAmtFmt)
+            fgMReport.Item(I, MREPORT_TotalDeductAmt) = bmBase.FormatFS(vvOAmt, bmBase.gAmtFmt)
             rc.MoveNext()
         End While
         '*** 其他現金支出 End
@@ -339,13 +339,13 @@ Partial Public Class fmAP306
                 fgMReport.Item(I, MREPORT_ItemFreeAmt) = bmBase.FormatFS(vvVAmt, bmBase.gAmtFmt)  ' 額外收入 "+"
             End If
             '損益計算
-            fgMReport.Item(I, 4) = bmBase.FormatFS(bmBase.ValFS(fgMReport.Item(I, 1)) + bmBase.ValFS(fgMReport.Item(I, 2)) + bmBase.ValFS(fgMReport.Item(I, 3)) _
+            fgMReport.Item(I, MREPORT_TotalSale1) = bmBase.FormatFS(bmBase.ValFS(fgMReport.Item(I, MREPORT_TotalAmt)) + bmBase.ValFS(fgMReport.Item(I, MREPORT_ServiceAmt)) + bmBase.ValFS(fgMReport.Item(I, MREPORT_DiffOrderAmt)) _
             ,
             bmBase.gAmtFmt)
 
             ' Col 7 = col 4 - misc - discount, e.g. 11,200 - 300 - 500 = 10,400. It must run after
             ' col 4 is filled.
-            fgMReport.Item(I, 7) = bmBase.FormatFS(bmBase.ValFS(fgMReport.Item(I, 4)) - bmBase.ValFS(fgMReport.Item(I, 5)) - bmBase.ValFS(fgMReport.Item(I, 6)) _
+            fgMReport.Item(I, MREPORT_TotalSale2) = bmBase.FormatFS(bmBase.ValFS(fgMReport.Item(I, MREPORT_TotalSale1)) - bmBase.ValFS(fgMReport.Item(I, MREPORT_TotalSaleAdjust)) - bmBase.ValFS(fgMReport.Item(I, MREPORT_DiscountAmt)) _
             ,
             bmBase.gAmtFmt)
 
@@ -354,15 +354,15 @@ Partial Public Class fmAP306
             CustNum = Convert.ToInt32(bmBase.ValFS(fgMReport.Item(I, MREPORT_CustCount)))
             '單一顧客消費
             If CustNum <= 0 Then
-                fgMReport.Item(I, 16) = ""
+                fgMReport.Item(I, MREPORT_AVGPRICE) = ""
             Else
                 '2010/05/11
-                fgMReport.Item(I, 16) = "" & Int(bmBase.ValFS(fgMReport.Item(I, 7) / CustNum))
+                fgMReport.Item(I, MREPORT_AVGPRICE) = "" & Int(bmBase.ValFS(fgMReport.Item(I, MREPORT_TotalSale2) / CustNum))
             End If
             '實質營收
-            fgMReport.Item(I, MREPORT_PosAmt) = bmBase.FormatFS((bmBase.ValFS(fgMReport.Item(I, 7)) + bmBase.ValFS(fgMReport.Item(I, 8)) _
+            fgMReport.Item(I, MREPORT_PosAmt) = bmBase.FormatFS((bmBase.ValFS(fgMReport.Item(I, MREPORT_TotalSale2)) + bmBase.ValFS(fgMReport.Item(I, MREPORT_TaxAmt)) _
             - bmBase.ValFS(fgMReport.Item(I, MREPORT_ExpenseAmt)) + bmBase.ValFS(fgMReport.Item(I, MREPORT_TotalPrePay)) _
-             - bmBase.ValFS(fgMReport.Item(I, MREPORT_SVDeductAmt)) - (bmBase.ValFS(fgMReport.Item(I, 9)))) _
+             - bmBase.ValFS(fgMReport.Item(I, MREPORT_SVDeductAmt)) - (bmBase.ValFS(fgMReport.Item(I, MREPORT_TotalDeductAmt)))) _
                                                               , bmBase.gAmtFmt)
             '合計處理
             For vvI = 1 To fgMReport.Cols - 2
@@ -383,7 +383,7 @@ Partial Public Class fmAP306
         '合計單一顧客消費，須重新計算
         '消費總額 / 消費總數
         '2010/05/11
-        If bmBase.ValFS(fgMReport.Item(fgMReport.Rows - 1, MREPORT_CustCount)) > 0 Then fgMReport.Item(fgMReport.Rows - 1, 16) = "" & Int(bmBase.ValFS((fgMReport.Item(fgMReport.Rows - 1, 7) / fgMReport.Item(fgMReport.Rows - 1, MREPORT_CustCount))))
+        If bmBase.ValFS(fgMReport.Item(fgMReport.Rows - 1, MREPORT_CustCount)) > 0 Then fgMReport.Item(fgMReport.Rows - 1, MREPORT_AVGPRICE) = "" & Int(bmBase.ValFS((fgMReport.Item(fgMReport.Rows - 1, MREPORT_TotalSale2) / fgMReport.Item(fgMReport.Rows - 1, MREPORT_CustCount))))
 Exit_Flag:
         ' Any error skips all the remaining steps, so the grid can be left partly filled.
         On Error Resume Next

@@ -53,7 +53,7 @@ Partial Public Class fmAP306
 
             '表頭
             .FontSize = 12 : .FontBold = True : .LineSpacing = 110 : .SpaceBefore = 70
-            .TextAlign = CType(7, VSPrinter8Lib.TextAlignSettings)
+            .TextAlign = VSPrinter8Lib.TextAlignSettings.taJustMiddle
             vLine = gStoreID & bmBase._T(" 部門時段統計表", "")
             .Paragraph = vLine : frm.AddFGLine(vLine)
             ' A range starting on the 1st is titled as a month report.
@@ -66,10 +66,10 @@ Partial Public Class fmAP306
 
             '表格設定
             .FontSize = 8 : .FontBold = False
-            .TextAlign = CType(8, VSPrinter8Lib.TextAlignSettings)
+            .TextAlign = VSPrinter8Lib.TextAlignSettings.taLeftBottom
             .Paragraph = bmBase._T("日單位", "") & ":" & bmBase._T("千元", "")
             frm.AddFGLine(bmBase._T("日單位", "") & ":" & bmBase._T("千元", ""))
-            .CurrentY = .CurrentY + 200 : .TextAlign = CType(7, VSPrinter8Lib.TextAlignSettings)
+            .CurrentY = .CurrentY + 200 : .TextAlign = VSPrinter8Lib.TextAlignSettings.taJustMiddle
             ' One 800-wide first column, one 420-wide column per day, then the total and average
             ' columns. The header and every row must have this many '#'-separated cells.
             vFieldList = "<800"

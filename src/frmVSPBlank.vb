@@ -75,7 +75,7 @@ Public Sub ResetPage(ByVal piColCount As Integer, Optional ByVal psExportFileNam
     End If
     With vsp
         .ExportFile = sExportFileName
-        .ExportFormat = CType(1, ExportFormatSettings)
+        .ExportFormat = ExportFormatSettings.exFormatHTML
         .PhysicalPage = True
         ' This must stay equal to the value in initForm, because AddFGLine copies it into the
         ' grid's ClipSeparators.
@@ -106,7 +106,7 @@ Public Function IsPrinterInstalled(ByVal psPrinter As String) As Boolean
     Dim liLoop As Integer, sThisPrinter As String, bReturn As Boolean
     bReturn = False
     For liLoop = 0 To (vsp.NDevices - 1)
-        sThisPrinter = vsp.Devices(CShort(liLoop))
+        sThisPrinter = vsp.Devices(liLoop)
         ' The match is exact and case-sensitive against the printer names vsp reports. The
         ' function returns False on any error.
         If sThisPrinter = psPrinter Then
@@ -133,7 +133,7 @@ Private Sub initForm()
         .TableSep = "|;"
         .LineSpacing = 120
         .SpaceBefore = 70
-        .TableBorder = CType(7, TableBorderSettings)
+        .TableBorder = TableBorderSettings.tbAll
 
         .MarginTop = 1200
         .MarginBottom = 1000
@@ -142,8 +142,8 @@ Private Sub initForm()
         .FontBold = False
         .Zoom = 80
         .LargeChangeVert = 6000
-        .NavBar = CType(3, NavBarSettings)
-        .TextAlign = CType(6, TextAlignSettings)
+        .NavBar = NavBarSettings.pbMenu + NavBarSettings.pbVScrollBar
+        .TextAlign = TextAlignSettings.taCenterMiddle
     End With
 ExitPoint:
     On Error Resume Next
@@ -184,7 +184,7 @@ Private Sub cmdSetupPrinter_Click(ByVal eventSender As System.Object, ByVal even
     If vsp.PageCount = 0 Then
         Exit Sub
     End If
-    If vsp.PrintDialog(CType(2, PrintDialogSettings)) = True Then
+    If vsp.PrintDialog(PrintDialogSettings.pdPrinter) = True Then
         vsp.PrintDoc()
     End If
     Exit Sub
@@ -284,7 +284,7 @@ Private Sub cmdSavePDF_Click(ByVal eventSender As System.Object, ByVal eventArgs
     sFileName = sFileName & ".pdf"
     bHaveCutePDF = False
     For liLoop = 0 To (vsp.NDevices - 1)
-        sPrinter = vsp.Devices(CShort(liLoop))
+        sPrinter = vsp.Devices(liLoop)
         ' The printer name must match exactly.
         If sPrinter = "CutePDF Writer" Then
             bHaveCutePDF = True
