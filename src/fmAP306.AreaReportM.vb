@@ -40,7 +40,7 @@ Partial Public Class fmAP306
             frm.AddFGLine(sTmp)
             frm.fvProgID = "BK0306(M)"
             frm.ResetPage(20)
-            frm.vsp.Orientation = 1
+            frm.vsp.Orientation = VSPrinter8Lib.OrientationSettings.orLandscape
             Dim CPayNo As String, CPayName As String, tPayNo As String, tPayName As String
             ' When getMainPayType returns False, CPayNo, CPayName and tPayNo fall back to fixed
             ' labels.

@@ -3,7 +3,7 @@ Partial Public Class fmAP306
 
     Private Sub cmdPrint_U_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdPrint_U.Click
         On Error GoTo Err_
-        Dim s1 As String = ""
+        Dim sMsg As String = ""
         Dim strMsg As String = ""
         Dim iNum As Integer
         Dim iCol As Integer
@@ -80,30 +80,29 @@ Partial Public Class fmAP306
             strMsg = CalcDayKPType(dDay, "", vKPType, iNum)
             OpMsg = FormatFS(dDay, "dd") & "(" & sTmp & ")"
             OpMsg = OpMsg & vbTab & iNum
-            Dim iSumQty As Object = 0
+            Dim dSumKPAmt As Object = 0
             For i = 1 To fgKPtype.Rows - 1
-                Dim k As Object = fgKPtype(i, 0)
-                Dim tmp3 As Object = CalcDayKPType(dDay, "", k, "")
-                OpMsg = OpMsg & vbTab & tmp3
-                iSumQty = iSumQty + tmp3
+                Dim dKPAmt As Object = CalcDayKPType(dDay, "", fgKPtype(i, 0), "")
+                OpMsg = OpMsg & vbTab & dKPAmt
+                dSumKPAmt = dSumKPAmt + dKPAmt
             Next
             ' Other departments is the part of the day's sales total not covered by the listed
             ' categories.
-            Dim sOT As Object = dTTL - iSumQty
-            OpMsg = OpMsg & vbTab & sOT
-            Dim sLS As Object
+            Dim dOtherAmt As Object = dTTL - dSumKPAmt
+            OpMsg = OpMsg & vbTab & dOtherAmt
+            Dim dLossAmt As Object
             vSQL = "Select sum(price * odqty) as sumAmt from prodrpt"
             vSQL = vSQL & " where proddate = " & goFC.QuotDate(dDay)
             RS = goFC.Execute(vSQL, 0)
             ' SUM returns NULL when no prodrpt rows match the date, and appending "" turns that
             ' into an empty string before ValFS.
             If RS.EOF Then
-                sLS = 0
+                dLossAmt = 0
             Else
-                sLS = bmBase.ValFS(RS("SumAmt") & "")
+                dLossAmt = bmBase.ValFS(RS("SumAmt") & "")
             End If
             'print on gird
-            OpMsg = OpMsg & vbTab & dTTL & vbTab & dTotal & vbTab & sLS & vbTab & (dTTL - dTotal) - sLS
+            OpMsg = OpMsg & vbTab & dTTL & vbTab & dTotal & vbTab & dLossAmt & vbTab & (dTTL - dTotal) - dLossAmt
 
             'Print Date
             fgTmp.AddItem(OpMsg)
@@ -127,7 +126,7 @@ Partial Public Class fmAP306
         ' is the discount total and Cols-4 is the sales total.
         dTotal = bmBase.ValFS(CStr(fgTmp(fgTmp.Rows - 2, fgTmp.Cols - 3)))
         dTTL = bmBase.ValFS(CStr(fgTmp(fgTmp.Rows - 2, fgTmp.Cols - 4)))
-        Dim D As Object = dTotal
+        Dim dDiscountLeft As Object = dTotal
         Dim vShare As Object
         ' The share row holds each category's month total less its share of the month's discount,
         ' where share = Int(discount * category / sales total + 0.5). For example, a discount of
@@ -142,8 +141,8 @@ Partial Public Class fmAP306
             End If
             ' Capping each share at the discount still unassigned keeps the sum of shares from
             ' going above the month's discount when rounding goes up.
-            If vShare > D Then vShare = D
-            D -= vShare
+            If vShare > dDiscountLeft Then vShare = dDiscountLeft
+            dDiscountLeft -= vShare
             dLast -= vShare
 
             fgTmp(fgTmp.Rows - 1, iCol) = dLast
@@ -151,11 +150,11 @@ Partial Public Class fmAP306
         ' Any discount still unassigned after the category pass is taken whole from the last
         ' non-zero column, scanning from other departments (Cols-5) back to column 2. For example,
         ' a discount of 10 over three equal categories gives shares of 3 each, leaving 1.
-        If D > 0 Then
+        If dDiscountLeft > 0 Then
             For iCol = fgTmp.Cols - 5 To 2 Step -1
                 dLast = bmBase.ValFS(CStr(fgTmp(fgTmp.Rows - 1, iCol)))
                 If dLast <> 0 Then
-                    dLast -= D
+                    dLast -= dDiscountLeft
                     fgTmp(fgTmp.Rows - 1, iCol) = dLast
                     Exit For
                 End If
@@ -163,16 +162,16 @@ Partial Public Class fmAP306
         End If
 
         If fgTmp.Rows <= 3 Then
-            s1 = bmBase._T("無資料", "")
-            frmMsg.ShowMsg(s1, "", False)
+            sMsg = bmBase._T("無資料", "")
+            frmMsg.ShowMsg(sMsg, "", False)
         Else
             Dim vTitle As Object
             Dim vFld As Object
             Dim i1 As Integer
             Dim k1 As Integer
-            Dim t1 As Object, j1 As Object
-            Dim X1 As Object, Y1 As Object
-            Dim iVw As Object
+            Dim iVisibleCols As Object, iPages As Object
+            Dim iPageCols As Object, vTableTop As Object
+            Dim iPage As Object
             Dim iColB As Object, iColE As Object
 
             Dim fmVS As New frmVSPBlank
@@ -191,9 +190,6 @@ Partial Public Class fmAP306
             fmVS.vsp.DocName = gStoreID & "_" & fmVS.fvHeader & "_" & bmBase.FormatFS(sDateB, "yyyyMM") & ".pdf"
 
             fmVS.AddFGLine(fmVS.fvHeader & "####" & gStoreID)
-
-            Dim Total_X As Object
-            Total_X = fgKPtype.Rows - 1
 
             With fmVS.vsp
                 .FontName = "Tahoma"
@@ -227,19 +223,19 @@ Partial Public Class fmAP306
                 .FontSize = 9
                 .TextAlign = VSPrinter8Lib.TextAlignSettings.taCenterBaseline
 
-                Y1 = .CurrentY
+                vTableTop = .CurrentY
 
                 ' A single table is printed only when the visible columns fit within 16. Otherwise
                 ' the columns are split into blocks of 16 indexes, one block per page.
-                X1 = 16
+                iPageCols = 16
                 If gvProdAPP = "Y" Then
-                    t1 = fgTmp.Cols
+                    iVisibleCols = fgTmp.Cols
                 Else
                     ' Without gvProdAPP, the cake count (column 1) and write-off (Cols-2) columns
                     ' are hidden, so two fewer columns are counted.
-                    t1 = fgTmp.Cols - 2
+                    iVisibleCols = fgTmp.Cols - 2
                 End If
-                If t1 <= X1 Then
+                If iVisibleCols <= iPageCols Then
                     If gvProdAPP = "Y" Then
                         fgTmp.ColHidden(1) = False
                         fgTmp.ColHidden(fgTmp.Cols - 2) = False
@@ -258,9 +254,9 @@ Partial Public Class fmAP306
                         vFld = vFld & "#>900"
                     Next
                     If gvProdAPP = "Y" Then
-                        vFld = vFld & CStr("#>900#>1000#>900#>1000#>1000" & ";")
+                        vFld = vFld & "#>900#>1000#>900#>1000#>1000;"
                     Else
-                        vFld = vFld & CStr("#>900#>1000#>1000#>1000" & ";")
+                        vFld = vFld & "#>900#>1000#>1000#>1000;"
                     End If
                     vTitle = ""
                     For k1 = 0 To fgTmp.Cols - 1
@@ -300,8 +296,8 @@ Partial Public Class fmAP306
                 Else 'Long Rs
 
                     .TextAlign = VSPrinter8Lib.TextAlignSettings.taRightBaseline
-                    j1 = Int(fgTmp.Cols / X1)
-                    If fgTmp.Cols Mod X1 > 0 Then j1 = j1 + 1
+                    iPages = Int(fgTmp.Cols / iPageCols)
+                    If fgTmp.Cols Mod iPageCols > 0 Then iPages = iPages + 1
 
                     If gvProdAPP = "Y" Then
                         fgTmp.ColHidden(1) = False
@@ -312,14 +308,14 @@ Partial Public Class fmAP306
                         fgTmp.ColHidden(fgTmp.Cols - 2) = True
 
                     End If
-                    For iVw = 1 To j1
-                        If iVw > 1 Then .NewPage()
+                    For iPage = 1 To iPages
+                        If iPage > 1 Then .NewPage()
 
                         ' Each later page starts its table at the same height as the first page's
                         ' table.
-                        .CurrentY = Y1
-                        iColB = (iVw - 1) * X1
-                        iColE = iVw * X1 - 1
+                        .CurrentY = vTableTop
+                        iColB = (iPage - 1) * iPageCols
+                        iColE = iPage * iPageCols - 1
                         vFld = ""
                         vTitle = ""
                         ' Hidden columns are skipped, so a page can carry fewer than 16 columns.

@@ -14,8 +14,8 @@ Partial Public Class fmAP306
         Dim DateB As Object
         Dim DateE As Object
         Dim CPrinter As Object
-        Dim prints As frmVSPBlank
-        Dim regrslt As Object
+        Dim frm As frmVSPBlank
+        Dim vRemarkParts As Object
 
         CardNo = ""
         TxnDate = ""
@@ -31,13 +31,13 @@ Partial Public Class fmAP306
         ' run.
         cmdPrintICBalance.Visible = False
         DoEvents()
-        prints = New frmVSPBlank
+        frm = New frmVSPBlank
         CPrinter = GetSetting("AP7", "KP", "CPrinter", "")
-        If prints.IsPrinterInstalled(CPrinter) Then prints.vsp.Device = CPrinter
-        prints.fvHeader = _T("IC卡交易餘額表", "")
-        prints.ResetPage(10, "")
+        If frm.IsPrinterInstalled(CPrinter) Then frm.vsp.Device = CPrinter
+        frm.fvHeader = _T("IC卡交易餘額表", "")
+        frm.ResetPage(10, "")
 
-        With prints.vsp
+        With frm.vsp
             .TableSep = "#;"
             .StartDoc()
             ' Narrow paper gets a left margin. Wider paper is split into two columns.
@@ -49,10 +49,10 @@ Partial Public Class fmAP306
 
             .FontSize = 14
             .FontBold = True
-            .TextAlign = 7
+            .TextAlign = VSPrinter8Lib.TextAlignSettings.taJustMiddle
             .Paragraph = _T("IC卡交易餘額表", "")
-            prints.AddFGLine(_T("IC卡交易餘額表", ""))
-            .TextAlign = 6
+            frm.AddFGLine(_T("IC卡交易餘額表", ""))
+            .TextAlign = VSPrinter8Lib.TextAlignSettings.taCenterMiddle
             .FontBold = False
             .CurrentY = .CurrentY + 100
 
@@ -60,14 +60,14 @@ Partial Public Class fmAP306
             Dim sTitle As Object
             sTitle = _T("統計至:", "") & DateE
             .Paragraph = sTitle
-            prints.AddFGLine(sTitle)
+            frm.AddFGLine(sTitle)
             .CurrentY = .CurrentY + 100
 
             Dim sCols As Object, sHdrs As Object, sData As Object
             sCols = "<950#<1100#>800#>700;" '文字,  文字靠左, 
             sHdrs = _T("卡號#最近交易#總抵扣#餘額;", "")
             .AddTable(sCols, "", sHdrs)
-            prints.AddFGLine(sHdrs)
+            frm.AddFGLine(sHdrs)
 
             vSQL = "Select Distinct CardNo From VCardLOG "
             vSQL = vSQL & " where TxnDate <= " & goFC.QuotDate(DateE)
@@ -98,8 +98,8 @@ Partial Public Class fmAP306
                     Remark = "" & RsTmp2("Remark")
                     ' Only the text before the first comma holds the balance. The rest of the
                     ' remark is dropped.
-                    regrslt = Split(Remark, ",")
-                    Remark = regrslt(0)
+                    vRemarkParts = Split(Remark, ",")
+                    Remark = vRemarkParts(0)
                     ' The balance follows a four-character label. For example, "交易餘額350" becomes
                     ' "350" and adds 350 to the grand total.
                     If LeftFS(Remark, 4) = _T(_T("交易餘額", ""), "") Then
@@ -137,7 +137,7 @@ Partial Public Class fmAP306
                 sData = sData & SumAmt & "#"
                 sData = sData & Remark & ";"
                 .AddTable(sCols, sHdrs, sData, "", "", True)
-                prints.AddFGLine(sData)
+                frm.AddFGLine(sData)
 
                 RsTmp.MoveNext()
             Loop
@@ -146,12 +146,12 @@ Partial Public Class fmAP306
             .FontBold = True
             .FontSize = 12
             .Paragraph = _T("餘額總計: ", "") & SumIcAmt
-            prints.AddFGLine(_T("IC卡交易總計:", "") & SumIcAmt)
+            frm.AddFGLine(_T("IC卡交易總計:", "") & SumIcAmt)
             .EndDoc()
         End With
 
         Me.Cursor = Cursors.Default
-        prints.ShowDialog()
+        frm.ShowDialog()
 
 ' Both a date check failure and an error end here, so the cursor and the button are always
 ' restored.

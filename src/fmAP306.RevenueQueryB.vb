@@ -132,7 +132,7 @@ Partial Public Class fmAP306
             If CustNum = 0 Then
                 CustNum = CheckNum
             End If
-            fgMReport.Item(I, Me.MREPORT_CustCount) = CustNum & ""
+            fgMReport.Item(I, MREPORT_CustCount) = CustNum & ""
             fgMReport.Item(I, MREPORT_DiscountAmt) = bmBase.FormatFS(Math.Abs(vvDiscAmt), bmBase.gAmtFmt)
             fgMReport.Item(I, MREPORT_TaxAmt) = bmBase.FormatFS(Math.Abs(vvTaxAmt), bmBase.gAmtFmt)
             fgMReport.Item(I, MREPORT_ServiceAmt) = bmBase.FormatFS(Math.Abs(vvSVAmt), bmBase.gAmtFmt)
@@ -266,7 +266,7 @@ Partial Public Class fmAP306
             SumAmt = bmBase.ValFS(rc("SumAmt") & "")
             vvOPDate = rc("OPDate") & ""
             I = DateDiff("d", pvDateB, vvOPDate) + 1
-            fgMReport.Item(I, Me.MREPORT_TotalPrePay) = bmBase.FormatFS(Math.Abs(SumAmt), bmBase.gAmtFmt)
+            fgMReport.Item(I, MREPORT_TotalPrePay) = bmBase.FormatFS(Math.Abs(SumAmt), bmBase.gAmtFmt)
             rc.MoveNext()
         End While
 

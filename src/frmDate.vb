@@ -40,7 +40,6 @@ Public Class frmDate
         Dim dayIndex As Integer
         Dim totalDays As Integer
         Dim weekOfMonth As Integer
-        Dim currentWeekOfMonth As Integer
         Dim height As Integer
         Dim width As Integer
         Dim buttonMargin As Integer
