@@ -8,7 +8,7 @@ Partial Module bmBK3
         On Error GoTo ErrorExit
         CheckVoid = False
         Dim rsTmp As FitsRS
-        Dim vCheckNo As String, vRemark As String, vDesc As String
+        Dim vCheckNo As String, vDesc As String
         Dim i As Integer
         Dim vStoreID As String = ""
         vCheckNo = psCheckNo

@@ -398,7 +398,6 @@ ErrHand:
         Dim dDeductAmt As Object
         Dim dTaxAmt As Object
         Dim dPrePayAmt As Object
-        Dim dOPDate As Object = pvOPDate
         Dim sPOSID As Object
         pvCheckAmt = 0
         pvDeductAmt = 0

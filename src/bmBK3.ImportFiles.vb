@@ -16,7 +16,6 @@ Partial Module bmBK3
         lsFileNameFull = bmBase.AddBackslash(pvDir, "\") & pvFileName
         If Not FileExists(lsFileNameFull) Then Exit Function
         lsFileName = GetFileNameNoExt(pvFileName)
-        Dim lsFlag = VB.Mid(lsFileName, 1, 2)
         lsFileName = VB.Mid(lsFileName, 3)
         Dim oAry = InStr(1, lsFileName, "_", CompareMethod.Text)
         Dim lvStoreID, lvOrderNo
@@ -140,7 +139,6 @@ Err_Exit:
         End If
         lrSTMP1 = New StreamReader(psFileName, System.Text.Encoding.Default)
         lsTableName = "" : lsFID = ""
-        Dim lsValue As String = ""
         Dim liLine As Integer = 0
         Dim liFileDateKey As Integer, liUpdDateKey As Integer
         While lrSTMP1.EndOfStream = False

@@ -186,11 +186,7 @@ ErrorHandler:
     Public Function SaveLocalData(ByVal pvDir As String, ByRef pvErrMsg As String) As Boolean
         On Error GoTo ErrorHandler
         Dim pvPath As String
-        Dim pvFileXLS As String
-        Dim pvFileTXT As String
         Dim pvRst As FitsRS
-        Dim pvFsoFile As Object
-        Dim rsIni As ADODB.Recordset
         SaveLocalData = False
         Dim sTblName As String
         Dim pvFile As String
@@ -429,8 +425,6 @@ ErrorHandler:
         CheckINVPrint = False
         Dim hPort As IntPtr
         Dim sMsg As String
-        Dim iPrinterStatus As Integer
-        Dim iReturn As Integer
         If UCase(Mid(pvInvPrintPort, 1, 3)) <> "COM" Then
             '判斷其他型別
             GoTo ExitProc

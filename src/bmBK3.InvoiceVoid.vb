@@ -157,7 +157,7 @@ ErrorHand:
         On Error GoTo ErrorHand
         InvoiceUnVoid = False
 
-        Dim vOPDate, vChkNo, vDelMark, vBNo, vInvNo, vRNo, vPOSID
+        Dim vOPDate, vChkNo, vDelMark, vBNo, vRNo, vPOSID
 
         If psInvNo = "" Then
             GoTo ExitSub

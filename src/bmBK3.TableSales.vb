@@ -17,8 +17,8 @@ Partial Module bmBK3
         CalcTblSales = False
         Dim xfRS As FitsRS
         Dim lvRC As String
-        Dim lvTaxAmt, lvCashOut, lvSums, lvSums2, lvSums3 As Object
-        Dim lvCustTotal, lvDeductAmt As Object
+        Dim lvTaxAmt, lvSums, lvSums2, lvSums3 As Object
+        Dim lvCustTotal As Object
         Dim lvPrePayAmt, lvSalesAmt As Object
         Dim lvNIamt As Object
         Dim lvService As Object

@@ -20,18 +20,16 @@ Partial Module bmBK3
         Dim rsTemp As FitsRS
         Dim rsSum As FitsRS
         Dim ii As Integer
-        Dim lsText As String, lsRowText As String, lsCheckNo As String
+        Dim lsRowText As String, lsCheckNo As String
         Dim liRow As Integer, liSeqCount As Integer, liCustTotal As Integer
         Dim lcCashAmt As Decimal, lcCheckAmt As Decimal
         Dim lsKPItemNo As String
-        Dim lcAmt As Decimal, lcFreeAmt As Decimal, lcDOAmt As Decimal, lcMinAmtAdd As Decimal
+        Dim lcAmt As Decimal, lcFreeAmt As Decimal, lcMinAmtAdd As Decimal
         Dim lcDiscount As Decimal, lcSalesNet As Decimal, lcSalesTotal As Decimal
-        Dim lcNIamt As Decimal, lcCMaddAmt As Decimal
+        Dim lcNIamt As Decimal
         Dim lcPayAmt1 As Decimal, lcPayAmt2 As Decimal, lcPayAmt3 As Decimal, lcPayAmt4 As Decimal
         Dim lcLiGuan As Decimal, lcService As Decimal, lcTax As Decimal, lcPrePayAmt As Decimal
 
-        Dim lsPayCode As String '列印
-        Dim ldRefund As Decimal '列印
         '開始計算營收
 
         vSQL = "SELECT h.OrderPID, h.TblName, c.* ,  ti.TblType"

@@ -30,7 +30,6 @@ Partial Module bmBK3
         Dim liTaxAmt, pnDeductAmt, liNIamt, liCheckCount As Object
 
         Dim vSqlCheck As Object
-        Dim opDate As Object = pvOPDate
 
         pvCheckAmt = 0
         pvDeductAmt = 0

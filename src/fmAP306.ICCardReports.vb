@@ -84,7 +84,7 @@ ErrHand:
         Dim sTxnKind As Object
         Dim sRemark As String = ""
         Dim sDate As Object
-        Dim cTAmt, cBal As Object
+        Dim cTAmt As Object
         Dim iTPoint As Object
 
         oPrt.fvHeader = _T("IC卡交易月報表")

@@ -17,7 +17,6 @@ Partial Public Class fmAP306
       On Error GoTo ErrorHandler
 
       Dim lsLog As String = ""
-      Dim lsErr As String = ""
       ' Dates are compared as strings, so they must be in a format whose text order matches date
       ' order. A reversed range is only logged, and nothing is printed.
       If psDateE < psDateB Then

@@ -49,9 +49,7 @@ ErrHand:
         Dim sDayE As Object
         Dim sCurr As Object
         Dim oRs As FitsRS
-        Dim sWhere As String = ""
         Dim sRptFile As String
-        Dim sGrp As String = ""
         Dim sTitle1 As String
         Dim sCol As String
         Dim sStr As String

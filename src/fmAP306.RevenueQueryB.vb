@@ -17,13 +17,6 @@ Partial Public Class fmAP306
         On Error GoTo ErrHand
         Dim I As Integer
         Dim rc As FitsRS
-        Dim rcM As FitsRS
-        Dim AmtFld As String '名字要長
-        Dim vbPrinter As String
-        Dim vbPart As String
-        Dim vbScale As String
-        Dim vbChecks As String
-        Dim vvAmt1 As Decimal
         Dim SumAmt As Decimal
         Dim CheckNum As Integer
         Dim CustNum As Integer
@@ -37,23 +30,13 @@ Partial Public Class fmAP306
         Dim vvOAmt As Object
         Dim vvVAmt As Decimal
         Dim vvDeductAmt As Object
-        Dim vvOqty As Decimal
-        Dim vvOPrice As Decimal
-        Dim vvPayDay As Object
-        Dim vvWeekDay As Integer
         Dim vvOPDate As Object
-        Dim vvNo As Integer
         Dim vvI As Integer
         Dim vvPayAmt1 As Object
         Dim vvPayAmt2 As Object
         Dim vvPayAmt3 As Object
         Dim vvPayAmt4 As Object
-        Dim vvTPayAmt As Decimal
-        Dim vvCOntinue As Integer
         Dim vvMOpDate As Object
-        Dim vvOpDate2 As Object
-        Dim vvDnty As String
-        Dim vvDntyAmt As Decimal
         '20150622 For 付現,X月份
         Dim vvGPayType1 As String = ""
         Dim vvGPayType2 As String = ""

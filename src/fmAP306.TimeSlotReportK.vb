@@ -7,7 +7,6 @@ Partial Public Class fmAP306
     Private Sub cmdPrintK_Click(sender As System.Object, e As System.EventArgs) Handles cmdPrintK.Click
         On Error GoTo ErrProc
         Dim StrMsg As String = ""
-        Dim StrMsg1 As String = ""
         Dim rs As FitsRS, vFieldList As Object
         Dim vOPDate As Date, vKPType As Object, vKPName As Object
         Dim vDay As Object, vMonth As Object, row As Integer

@@ -282,7 +282,6 @@ L1:
     Private Sub initForm()
         On Error GoTo L1
 
-        Dim sFltr As String = ""
 
         ' The sizer is off while the grid is rebuilt. L0 turns it back on even if setup fails.
         C1SizerLight1.Enabled = False

@@ -6,7 +6,7 @@ Public Class frmVSPBlank
 Private Function getAQUploadFileName() As String
     On Error GoTo ErrorHandler
     '格式: AQ_Session(xxx)_20140102.html
-    Dim sPath As String, sName As String, sExt As String, sFName As String, liNo As Integer
+    Dim sPath As String, sName As String, sFName As String, liNo As Integer
     If fvHeader <> "" Then '如果有傳入檔頭, 以檔頭文字為檔名
         sFName = fvHeader & ".html"
         ' Only "/" is removed. Any other character in the header goes into the file name
@@ -232,7 +232,6 @@ Private Sub cmdSaveCSV_Click(ByVal eventSender As System.Object, ByVal eventArgs
     On Error GoTo ErrorHandler
 
     Dim sFileName As String, liLoop As Integer
-    Dim sSearch As String, sIndex As String
     Dim SaveFile As New SaveFileDialog
     '=== 讀取檔案名稱
     If fvHeader <> "" Then
@@ -360,7 +359,7 @@ Private Sub cmdUpload_Click(ByVal eventSender As System.Object, ByVal eventArgs 
 
     On Error GoTo ErrorHandler
     Dim sMailBody As String, sLastReportFile As String, sAQUploadFile As String
-    Dim sMailTo As String, sMailFrom As String, sSubject As String, sMsg As String = ""
+    Dim sMailTo As String, sSubject As String, sMsg As String = ""
     ' Hiding the button blocks a second click while converting or mailing. ExitPoint shows it
     ' again on every path, including errors.
     cmdUpload.Visible = False
