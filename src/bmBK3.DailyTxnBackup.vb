@@ -12,9 +12,9 @@ Partial Module bmBK3
     '*    Create Date : 2012/09/28
     '****************************************************************
     Public Function DailyTXNbackup(ByVal pvOPDate As String, ByVal pvTxnFile As String) As Boolean
-        ' Any error before the On Error Resume Next below goes to L1, so the function returns
+        ' Any error before the On Error Resume Next below goes to ErrorHandler, so the function returns
         ' False.
-        On Error GoTo L1
+        On Error GoTo ErrorHandler
 
         ' Stays False unless execution reaches the assignment after the last section.
         DailyTXNbackup = False
@@ -240,7 +240,7 @@ Partial Module bmBK3
             Call SaveDDTable(vTABLE_ID, rsTemp, FS)
         End If
 
-        ' From here on errors no longer jump to L1. A failing query is skipped by the
+        ' From here on errors no longer jump to ErrorHandler. A failing query is skipped by the
         ' Err.Number tests below, and the function still reaches the line that returns True.
         On Error Resume Next
         vTABLE_ID = "TABLECSV_TK_H_X"
@@ -442,16 +442,16 @@ Partial Module bmBK3
 
         ' Reached only when nothing before the On Error Resume Next failed.
         DailyTXNbackup = True
-ERR_Renamed:
+ExitPoint:
         ' Close runs on both the success and the error path. If the file could not be opened,
         ' FS is Nothing and the failed Close is ignored.
         On Error Resume Next
         FS.Close()
         Exit Function
-L1:
+ErrorHandler:
         ' ErrorProc logs the failure and control returns to close the file, so the result
         ' stays False. The Resume Next after it is never reached.
-        Call ErrorProc("bmBK3_DailyTXNbackup") : GoTo ERR_Renamed
+        Call ErrorProc("bmBK3_DailyTXNbackup") : GoTo ExitPoint
         Resume Next
     End Function
 
@@ -460,12 +460,12 @@ L1:
     ''' reported as False.
     ''' </summary>
     Public Function DBTableExists(ByVal pCnt As FitsConnection, ByVal pvTableName As String) As Boolean
-        On Error GoTo L1
+        On Error GoTo ErrorHandler
 
         DBTableExists = False
         ' A missing or closed connection returns False without running a query.
-        If pCnt Is Nothing Then GoTo ERR_Renamed
-        If pCnt.IsOpen = False Then GoTo ERR_Renamed
+        If pCnt Is Nothing Then GoTo ExitPoint
+        If pCnt.IsOpen = False Then GoTo ExitPoint
         Dim rsTemp As FitsRS
         ' pvTableName is put into the SQL unquoted, so it must be a plain table name.
         vSQL = "Select count(*) from " & pvTableName
@@ -473,14 +473,14 @@ L1:
         ' no data is counted.
         vSQL = vSQL & " Where 1 <> 1 "
         rsTemp = pCnt.Execute(vSQL)
-        If rsTemp Is Nothing Then GoTo ERR_Renamed
+        If rsTemp Is Nothing Then GoTo ExitPoint
         DBTableExists = True
-ERR_Renamed:
+ExitPoint:
         On Error Resume Next
         Exit Function
-L1:
+ErrorHandler:
         ' Errors here are recorded through ErrorSave, and the result stays False.
-        Call ErrorSave("fdBK3_DBTableExists", "") : GoTo ERR_Renamed
+        Call ErrorSave("fdBK3_DBTableExists", "") : GoTo ExitPoint
         Resume Next
     End Function
 

@@ -17,11 +17,11 @@ Partial Module bmBK3
         If Not FileExists(lsFileNameFull) Then Exit Function
         lsFileName = GetFileNameNoExt(pvFileName)
         lsFileName = VB.Mid(lsFileName, 3)
-        Dim oAry = InStr(1, lsFileName, "_", CompareMethod.Text)
+        Dim liPos = InStr(1, lsFileName, "_", CompareMethod.Text)
         Dim lvStoreID, lvOrderNo
-        If oAry > 1 Then
-            lvStoreID = VB.Mid(lsFileName, oAry + 1)
-            lvOrderNo = VB.Mid(lsFileName, 1, oAry - 1)
+        If liPos > 1 Then
+            lvStoreID = VB.Mid(lsFileName, liPos + 1)
+            lvOrderNo = VB.Mid(lsFileName, 1, liPos - 1)
         Else
             lvOrderNo = lsFileName : lvStoreID = ""
         End If
@@ -133,9 +133,9 @@ Err_Exit:
         Dim lsFileName = GetFileName(psFileName) : Dim lsTmp As Object, lsFID As String
         Dim lsDate = Mid(lsFileName, 3, 8) : lsDate = DateAddSep(lsDate)
         Dim lsSlipNo = Mid(lsFileName, 12)
-        Dim oAy = InStr(1, lsSlipNo, ".txt", CompareMethod.Text)
-        If oAy > 1 Then
-            lsSlipNo = Mid(lsSlipNo, 1, oAy - 1)
+        Dim liPos = InStr(1, lsSlipNo, ".txt", CompareMethod.Text)
+        If liPos > 1 Then
+            lsSlipNo = Mid(lsSlipNo, 1, liPos - 1)
         End If
         lrSTMP1 = New StreamReader(psFileName, System.Text.Encoding.Default)
         lsTableName = "" : lsFID = ""

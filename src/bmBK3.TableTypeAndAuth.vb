@@ -215,17 +215,17 @@ ErrorHand:
         Dim lsTableName As String
         Dim lsColNames As String
         Dim lsValues As String, lsSQL As String
-        Dim tw As System.IO.StreamReader
+        Dim sr As System.IO.StreamReader
         Dim liTRows As Integer
         Dim lbBegin As Boolean
         LoadDDMenu = False
-        tw = New System.IO.StreamReader(pvFileName, System.Text.Encoding.Default)
+        sr = New System.IO.StreamReader(pvFileName, System.Text.Encoding.Default)
         lineNo = 0 : lsTableName = "" : liTRows = 0
         lsColNames = ""
         lsValues = "" : lsSQL = ""
         lbBegin = False
-        Do While Not tw.EndOfStream
-            pvLine = tw.ReadLine()
+        Do While Not sr.EndOfStream
+            pvLine = sr.ReadLine()
             lineNo = lineNo + 1
             If LeftFS(pvLine, 8) = "TABLECSV" Then
                 lsTableName = Mid(pvLine, 10)
@@ -234,7 +234,7 @@ ErrorHand:
                 goFC.SQL = "Delete from " & lsTableName & ""
                 Call goFC.ExecuteCMD("", 0)
                 '---讀入第二行Headers
-                pvLine = tw.ReadLine()
+                pvLine = sr.ReadLine()
                 lineNo = lineNo + 1
                 If Len(pvLine) < 1 Then
                     Exit Do
@@ -268,7 +268,7 @@ ErrorHand:
         LoadDDMenu = True
 ExitProc:
         On Error Resume Next
-        tw.Close()
+        sr.Close()
         Exit Function
 ErrorHand:
         If lineNo < 1 Then
@@ -359,17 +359,17 @@ ErrorHand:
         Dim pvLine As String
         Dim ArrLine() As String
         GetInvLast = ""
-        Dim tw As System.IO.StreamReader
+        Dim sr As System.IO.StreamReader
         If FileExists(psFileName) = False Then Return GetInvLast
 
-        tw = New System.IO.StreamReader(psFileName, System.Text.Encoding.Default)
-        pvLine = tw.ReadLine()
+        sr = New System.IO.StreamReader(psFileName, System.Text.Encoding.Default)
+        pvLine = sr.ReadLine()
         '--Line 1
         ArrLine = Split(pvLine, ",")
         GetInvLast = IIf(UBound(ArrLine) >= 1, Trim(ArrLine(0)), "") '---手動,點餐
 ExitProc:
         On Error Resume Next
-        tw.Close()
+        sr.Close()
         Exit Function
 ErrorHand:
         ErrorProc("GetInvLast")

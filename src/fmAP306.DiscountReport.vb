@@ -2,7 +2,7 @@ Partial Public Class fmAP306
     Inherits System.Windows.Forms.Form
 
     Private Sub cmdPrintDiscountT_Click(sender As System.Object, e As System.EventArgs) Handles cmdPrintDiscountT.Click
-        On Error GoTo L2
+        On Error GoTo ErrorHandler
         Dim vBlank As frmVSPBlank
         Dim RS As FitsRS
         Dim mMsg As String = ""
@@ -446,17 +446,17 @@ ToNext:
         lblMsg.Text = mMsg
 
         vBlank.ShowDialog()
-L1:
+ExitPoint:
         ' If an error occurs before vBlank is created, it is still Nothing here. Resume Next lets
         ' the cursor reset, and the failed Dispose does not re-enter the handler.
         On Error Resume Next
         Me.Cursor = Cursors.Default
         vBlank.Dispose()
         Exit Sub
-L2:
-        ' After logging, control returns to L1 so the cursor and form are always cleaned up.
+ErrorHandler:
+        ' After logging, control returns to ExitPoint so the cursor and form are always cleaned up.
         ErrorProc("cmdPrintDiscountT_Click")
-        GoTo L1
+        GoTo ExitPoint
         Resume Next
     End Sub
 

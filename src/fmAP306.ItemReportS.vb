@@ -14,7 +14,7 @@ Partial Public Class fmAP306
         Dim sSum1, sSum2 As String
         Dim ItemName As Object
         Dim FileLine As String
-        Dim sLimit87, odItem, ShipQty, ProdAmtX, OutItem, PCAmt, InvalidQty, PackAmt, InvalidAmt, PCQty, iPrice, ProdAmt, ProdQty As Object
+        Dim sNoKPTypeB, odItem, ShipQty, ProdAmtX, OutItem, PCAmt, InvalidQty, PackAmt, InvalidAmt, PCQty, iPrice, ProdAmt, ProdQty As Object
         Dim ii As Integer
         Dim SaleAmt, SaleItem, TItem As Object
         Dim sSelTypeNo, sSelTypeName, strSelTypeName, strSelTypeNo As String
@@ -78,7 +78,7 @@ Partial Public Class fmAP306
         fpt = New frmPrint
         ' UCase makes a stored "y" count as "Y". When the value is "Y", items whose KPType ends in
         ' B are excluded.
-        sLimit87 = UCase(GetSetting("AP7", "AP401", "chkNoKPTypeB", "N"))
+        sNoKPTypeB = UCase(GetSetting("AP7", "AP401", "chkNoKPTypeB", "N"))
 
         StartDate = Me.txtDateB.Text
         EndDate = Me.txtDateE.Text
@@ -149,7 +149,7 @@ Partial Public Class fmAP306
             vSQL &= "   And ( typeno < 900 or typeno > 1000 ) "
             vSQL &= "   And ( itemno < 900 or itemno > 1000 ) "
 
-            If sLimit87 = "Y" Then vSQL &= "  AND Not KPType like '%B' "
+            If sNoKPTypeB = "Y" Then vSQL &= "  AND Not KPType like '%B' "
             If sType <> "" Then vSQL = vSQL & "   AND TypeNo in " & sType
             ' The subtotal logic depends on this ordering. A category is closed when TypeNo
             ' changes, so rows of one type must arrive together or that type gets several

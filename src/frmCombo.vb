@@ -7,7 +7,7 @@ Public Class frmCombo
     Dim msF2 As String = ""
 
     Public Function PickRST(ByVal pRST As IRecordSetBase, ByRef psPickF1 As String, Optional ByRef psPickF2 As String = "", Optional ByVal psHead1 As String = "", Optional ByVal psHead2 As String = "") As Boolean
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
 
         PickRST = False
         ' Cleared before every show, so a pick from an earlier call on this reused form is not
@@ -29,7 +29,7 @@ Public Class frmCombo
         End If
         Exit Function
 
-L0:
+ErrorHandler:
         ErrorProc("fmComBo_PickRST")
         Exit Function
         Resume Next
@@ -37,7 +37,7 @@ L0:
     End Function
 
     Public Function PickF1(ByRef psPickItem As String, Optional ByVal psHead1 As String = "") As Boolean
-        On Error GoTo L1
+        On Error GoTo ErrorHandler
 
         PickF1 = False
         mbPicked = False
@@ -61,19 +61,19 @@ L0:
         psPickItem = msF1
         PickF1 = True
 
-L0:
+ExitPoint:
         On Error Resume Next
 
 
         Exit Function
-L1:
+ErrorHandler:
         ErrorProc("PickF1")
-        GoTo L0
+        GoTo ExitPoint
         Resume Next
     End Function
 
     Public Function PickList(ByRef psPickF1 As String, Optional ByRef psPickF2 As String = "", Optional ByVal psHead1 As String = "", Optional ByVal psHead2 As String = "") As Boolean
-        On Error GoTo L1
+        On Error GoTo ErrorHandler
 
         PickList = False
         mbPicked = False
@@ -92,17 +92,17 @@ L1:
         psPickF2 = msF2
         PickList = True
 
-L0:
+ExitPoint:
         On Error Resume Next
         Exit Function
-L1:
+ErrorHandler:
         ErrorProc("PickList")
-        GoTo L0
+        GoTo ExitPoint
         Resume Next
     End Function
 
     Public Sub AddItem(ByVal psItem As String, Optional ByVal psDscp As String = "")
-        On Error GoTo L1
+        On Error GoTo ErrorHandler
         Dim lsBuf As String = psItem
 
         ' A tab splits the text into the code and description cells. An empty description fills
@@ -111,18 +111,18 @@ L1:
         fgCode.AddItem(lsBuf)
         fgCode.AutoSize(0)
 
-L0:
+ExitPoint:
         On Error Resume Next
         Exit Sub
-L1:
+ErrorHandler:
         ErrorProc("AddItem")
-        GoTo L0
+        GoTo ExitPoint
         Resume Next
 
     End Sub
 
     Public Function SelectItem(ByRef psPickF1 As String, Optional ByRef psPickF2 As String = "", Optional ByVal psHead1 As String = "", Optional ByVal psHead2 As String = "") As Boolean
-        On Error GoTo L1
+        On Error GoTo ErrorHandler
 
         SelectItem = False
         mbPicked = False
@@ -141,17 +141,17 @@ L1:
         psPickF2 = msF2
         SelectItem = True
 
-L0:
+ExitPoint:
         On Error Resume Next
         Exit Function
-L1:
+ErrorHandler:
         ErrorProc("SelectItem")
-        GoTo L0
+        GoTo ExitPoint
         Resume Next
     End Function
 
     Public Function PickItem(ByVal psSQL As String, ByRef psPickF1 As String, Optional ByRef psPickF2 As String = "", Optional ByVal psHead1 As String = "", Optional ByVal psHead2 As String = "") As Boolean
-        On Error GoTo L1
+        On Error GoTo ErrorHandler
         PickItem = False
         mbPicked = False
         FGLoad(fgCode, psSQL)
@@ -167,17 +167,17 @@ L1:
         psPickF2 = msF2
         PickItem = True
 
-L0:
+ExitPoint:
         On Error Resume Next
         Exit Function
-L1:
+ErrorHandler:
         ErrorProc("fmCombo_PickItem")
-        GoTo L0
+        GoTo ExitPoint
         Resume Next
     End Function
 
     Public Function PickSQL(ByVal psSQL As String, ByRef psPickF1 As String, Optional ByRef psPickF2 As String = "", Optional ByVal psHead1 As String = "", Optional ByVal psHead2 As String = "") As Boolean
-        On Error GoTo L1
+        On Error GoTo ErrorHandler
         PickSQL = False
         mbPicked = False
         FGLoad(fgCode, psSQL)
@@ -190,12 +190,12 @@ L1:
         psPickF2 = msF2
         PickSQL = True
 
-L0:
+ExitPoint:
         On Error Resume Next
         Exit Function
-L1:
+ErrorHandler:
         ErrorProc("fmCombo_PickSQL")
-        GoTo L0
+        GoTo ExitPoint
         Resume Next
     End Function
 
@@ -211,11 +211,11 @@ L1:
     End Sub
 
     Private Sub fmPickF1_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
         RBottomForm(Me)
 
         Exit Sub
-L0:
+ErrorHandler:
         ErrorProc("frmComBo_Load")
         Exit Sub
         Resume Next
@@ -252,7 +252,7 @@ L0:
     End Sub
 
     Private Sub fgCode_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles fgCode.Click
-        On Error GoTo L1
+        On Error GoTo ErrorHandler
 
         ' MouseRow is 0 on the header and -1 outside the cells, so only clicks on data rows count
         ' as a pick.
@@ -269,21 +269,21 @@ L0:
 
         Me.Close()
 
-L0:
+ExitPoint:
         On Error Resume Next
         Exit Sub
-L1:
+ErrorHandler:
         ErrorProc("fgCode_Click")
-        GoTo L0
+        GoTo ExitPoint
         Resume Next
 
     End Sub
 
     Private Sub initForm()
-        On Error GoTo L1
+        On Error GoTo ErrorHandler
 
 
-        ' The sizer is off while the grid is rebuilt. L0 turns it back on even if setup fails.
+        ' The sizer is off while the grid is rebuilt. ExitPoint turns it back on even if setup fails.
         C1SizerLight1.Enabled = False
         Me.Text = _T("選取項目輔助視窗")
 
@@ -298,14 +298,14 @@ L1:
         fgCode.Rows = 1
         Me.KeyPreview = True
 
-L0:
+ExitPoint:
 
         On Error Resume Next
         C1SizerLight1.Enabled = True
         Exit Sub
-L1:
+ErrorHandler:
         ErrorProc("initForm")
-        GoTo L0
+        GoTo ExitPoint
         Resume Next
     End Sub
     Public Sub New()

@@ -8,7 +8,7 @@ Public Class frmPrint
 
     Private Function getAQUploadFileName() As String
         On Error GoTo ML_ERR
-        Dim xx As Integer
+        Dim iSeqNo As Integer
         Dim prefix As String, file As String
 
         ' Only "/" is removed from the header, e.g. "日報/月報" gives "日報月報.html".
@@ -21,7 +21,7 @@ Public Class frmPrint
             Dim xDate As String, yMsg As String
             xDate = Format(DateTime.Now, "yyMMdd")
             ' If numbering fails, the message is logged and shown, and no name is returned.
-            If Not goFC.GetNextXXNo("AQ", xDate, xx, "") Then
+            If Not goFC.GetNextXXNo("AQ", xDate, iSeqNo, "") Then
                 yMsg = _T("取號錯誤", "") & ":AQ/" + xDate
                 WriteLog(yMsg)
                 frmMsg.ShowMsg(yMsg, "", False)
@@ -29,7 +29,7 @@ Public Class frmPrint
             End If
             ' The name carries month and day but no year, e.g. "上傳報表_0315_12.html".
             prefix = "上傳報表_" & Format(DateTime.Now, "MMdd")
-            file = prefix & "_" & xx & ".html"
+            file = prefix & "_" & iSeqNo & ".html"
             getAQUploadFileName = file
         End If
 

@@ -11,19 +11,19 @@ Namespace My
             If Not DirExists(gWorkDir) Then
                 System.IO.Directory.CreateDirectory(gWorkDir)
             End If
-            Dim aINI As String = "AP7.ini"
+            Dim sIniName As String = "AP7.ini"
             Dim sENM As String
             Try
                 ' A missing file only shows a warning; InitGlobal still runs, and startup
                 ' continues even if it throws.
-                If Not FileExists(App.Path & "\..\DAT\" & aINI) Then MsgBox("ini Error:" & aINI)
-                InitGlobal(aINI, "")
+                If Not FileExists(App.Path & "\..\DAT\" & sIniName) Then MsgBox("ini Error:" & sIniName)
+                InitGlobal(sIniName, "")
             Catch ex As Exception
-                MsgBox("ini Error:" & aINI)
+                MsgBox("ini Error:" & sIniName)
             End Try
             WriteLog("................")
             WriteLog("EXE=" & App.EXEName)
-            WriteLog("INI=" & aINI)
+            WriteLog("INI=" & sIniName)
             WriteLog("LLID=" & LLID)
             WriteLog("AmtFmt=" & gAmtFmt)
             WriteLog("Calendar=" & gCalendar)
