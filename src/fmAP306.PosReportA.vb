@@ -80,8 +80,8 @@ ErrHand:
         Dim sdSumAmt As Decimal
         Dim sdPayAmt As Decimal
         Dim sCnt As Decimal
-        Dim nvCast As Object
-        Dim nvTotCast As Object
+        Dim sWeekDay As Object
+        Dim nvCustAvg As Object
 
         sRptFile = ""
 
@@ -166,7 +166,7 @@ ErrHand:
                 End If
                 sdOrderAmt += sdCalc
 
-                nvCast = CWeekDay(sCurr)
+                sWeekDay = CWeekDay(sCurr)
                 sdPayAmt1 = 0
                 sdPayAmt2 = 0
                 sdPayAmt3 = 0
@@ -245,17 +245,17 @@ ErrHand:
                 sumCntCheck += cntCheck
 
                 If sdCustTotal = 0 Then
-                    nvTotCast = 0
+                    nvCustAvg = 0
                 Else
                     ' Int(x + 0.5) rounds halves up. For example, 12345 / 40 = 308.6 shows 309.
-                    nvTotCast = Int(sdCalc / sdCustTotal + 0.5)
+                    nvCustAvg = Int(sdCalc / sdCustTotal + 0.5)
                 End If
 
                 sStr = ""
-                sStr = sStr & FormatFS(sCurr, "dd") & "(" & nvCast & ")#"
+                sStr = sStr & FormatFS(sCurr, "dd") & "(" & sWeekDay & ")#"
                 sStr = sStr & sdCustTotal & "#"
                 sStr = sStr & cntCheck & "#"
-                sStr = sStr & nvTotCast & "#"
+                sStr = sStr & nvCustAvg & "#"
                 sStr = sStr & FormatFS(sdCashAmt, gAmtFmt) & "#"
                 sStr = sStr & FormatFS(sdSumAmt, gAmtFmt) & "#"
                 sStr = sStr & FormatFS(sdPayAmt1, gAmtFmt) & "#"
@@ -274,17 +274,17 @@ ErrHand:
 
             .FontBold = True
             If sdPayAmt = 0 Then
-                nvTotCast = 0
+                nvCustAvg = 0
             Else
                 ' The totals average divides the summed m_check amounts by all customers. It is
                 ' not the mean of the daily figures.
-                nvTotCast = Int(sdOrderAmt / sdPayAmt + 0.5)
+                nvCustAvg = Int(sdOrderAmt / sdPayAmt + 0.5)
             End If
             sStr = ""
             sStr = sStr & _T("合計", "") & ":#"
             sStr = sStr & sdPayAmt & "#"
             sStr = sStr & sumCntCheck & "#"
-            sStr = sStr & nvTotCast & "#"
+            sStr = sStr & nvCustAvg & "#"
             sStr = sStr & FormatFS(sdCashIn, gAmtFmt) & "#"
             sStr = sStr & FormatFS(sdTotCash, gAmtFmt) & "#" 'ok9327 修正合計支出欄位加總 2012/08/17
             sStr = sStr & FormatFS(sdTotPayAmt1, gAmtFmt) & "#"
