@@ -61,7 +61,7 @@ Partial Public Class fmAP306
         vTitle2 = vbTab & vbTab & _T("客數")
         Do While Not RS.EOF
             vDept = RS("Code") & ""
-            vDscp = CStr(RS("Dscp") & "")
+            vDscp = RS("Dscp") & ""
             vTitle = vTitle & vbTab & vDept
             vTitle2 = vTitle2 & vbTab & vDscp
             RS.MoveNext()
@@ -437,7 +437,7 @@ Partial Public Class fmAP306
                     frm2.AddFGLine(vTable)
                     sumSum = 0
                     Do While Not RS.EOF
-                        vDept = CStr(RS("Dscp") & "")
+                        vDept = RS("Dscp") & ""
                         ' With the option on, ORDERI carries the item code itself. Otherwise it is
                         ' looked up in MENUITEM by TypeNo and ItemName, and items are filtered by
                         ' their own date and a non-empty check number rather than by the check.

@@ -30,7 +30,7 @@ Partial Public Class fmAP306
 
         RS = goFC.Execute(vSQL, 0)
         If Not RS.EOF Then
-            vKPType = CStr(RS("Code") & "")
+            vKPType = RS("Code") & ""
         End If
         iNum = 0
 

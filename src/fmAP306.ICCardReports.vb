@@ -135,15 +135,15 @@ ErrHand:
             oPrt.AddFGLine(sHead1)
 
             Do While Not rs.EOF
-                VCardID = CStr(rs("cardno") & "")
-                sTxnKind = CStr(rs("TxnType") & "")
-                sDate = CStr(rs("TxnDate") & "")
+                VCardID = rs("cardno") & ""
+                sTxnKind = rs("TxnType") & ""
+                sDate = rs("TxnDate") & ""
                 ' Keeps only month and day; for text like "yyyy/MM/dd..." characters 6 to 10 are
                 ' "MM/dd".
                 sDate = Mid(sDate, 6, 5) '只要月日
-                sRemark = CStr(rs("Remark") & "")
-                cTAmt = ValFS(CStr(rs("TxnAmt") & ""))
-                iTPoint = ValFS(CStr(rs("TxnPoint") & ""))
+                sRemark = rs("Remark") & ""
+                cTAmt = ValFS(rs("TxnAmt") & "")
+                iTPoint = ValFS(rs("TxnPoint") & "")
 
                 ' Without a description the raw type code is printed.
                 If Not GetCodeDscp("VCardLogType", sTxnKind, sStr) Then sStr = sTxnKind
@@ -185,9 +185,9 @@ ErrHand:
             rs = goFC.Execute(vSQL)
 
             Do While Not rs.EOF
-                sTxnKind = CStr(rs("TxnType") & "")
-                cTAmt = ValFS(CStr(rs("TAmt") & ""))
-                iTPoint = ValFS(CStr(rs("TPoint") & ""))
+                sTxnKind = rs("TxnType") & ""
+                cTAmt = ValFS(rs("TAmt") & "")
+                iTPoint = ValFS(rs("TPoint") & "")
 
                 If Not GetCodeDscp("VCardLogType", sTxnKind, sStr) Then sStr = sTxnKind
 
@@ -276,7 +276,7 @@ ErrHand:
             rs = goFC.Execute(vSQL)
 
             Do While Not rs.EOF
-                VCardID = CStr(rs("cardno") & "")
+                VCardID = rs("cardno") & ""
                 ' Subtotals restart for every card.
                 iSPoint = 0 : cSAmt = 0
 
@@ -286,7 +286,7 @@ ErrHand:
                 ' left out of the heading.
                 vSQL = "Select CustName From Cust Where CustNo = " & QuotStr(VCardID)
                 rs1 = goFC.Execute(vSQL)
-                If Not rs1.EOF Then sName = CStr(rs1("CustName") & "")
+                If Not rs1.EOF Then sName = rs1("CustName") & ""
 
                 .FontSize = 12
                 .CurrentY = .CurrentY + 200
@@ -308,13 +308,13 @@ ErrHand:
                 .AddTable(sTable1, "", sHead1)
                 oPrt.AddFGLine(sHead1)
                 Do While Not rs1.EOF
-                    sTxnKind = CStr(rs1("TxnType") & "")
-                    sRemark = CStr(rs1("Remark") & "")
-                    cTAmt = ValFS(CStr(rs1("TxnAmt") & ""))
+                    sTxnKind = rs1("TxnType") & ""
+                    sRemark = rs1("Remark") & ""
+                    cTAmt = ValFS(rs1("TxnAmt") & "")
                     ' CInt rounds points to a whole number; a value outside the Integer range
                     ' raises an error and ends the report through ErrHand.
-                    iTPoint = CInt(ValFS(CStr(rs1("TxnPoint") & "")))
-                    sDate = CStr(rs1("TxnDate") & "")
+                    iTPoint = CInt(ValFS(rs1("TxnPoint") & ""))
+                    sDate = rs1("TxnDate") & ""
                     sDate = Mid(sDate, 6, 5) '只要月日
                     cSAmt = cSAmt + cTAmt
                     iSPoint = iSPoint + iTPoint
